@@ -106,7 +106,7 @@ Namespace IO
                             ' StreamReader's default UTF-8 with preamble detection.
                             Dim XmlSR As System.IO.StreamReader
                             XmlSR = New System.IO.StreamReader(stream)
-                            Dim x As New Xml.XmlDocument
+                            Dim x As New System.Xml.XmlDocument
                             x.LoadXml(XmlSR.ReadToEnd)
                             Return x
 
@@ -151,18 +151,18 @@ Namespace IO
         ''' <param name="fileInfo">Info about current folder</param>
         ''' <param name="destinationPath">Full name of destination path</param>
         Public Shared Sub CopyFolders(ByVal fileCount As Integer, _
-                                               ByVal fileInfo() As IO.FileSystemInfo, _
+                                               ByVal fileInfo() As System.IO.FileSystemInfo, _
                                                ByVal destinationPath As String)
             Try
                 ' An entry with an empty Extension is treated as a folder and any other entry as a
                 ' file. destinationPath must already end with a backslash because names are
                 ' appended directly.
                 If fileInfo(fileCount).Extension = "" Then
-                    Dim tmpDirectoryInfo As IO.DirectoryInfo = fileInfo(fileCount)
+                    Dim tmpDirectoryInfo As System.IO.DirectoryInfo = fileInfo(fileCount)
 
-                    IO.Directory.CreateDirectory(destinationPath & tmpDirectoryInfo.Name)
+                    System.IO.Directory.CreateDirectory(destinationPath & tmpDirectoryInfo.Name)
 
-                    Dim dirSysInfo() As IO.FileSystemInfo = tmpDirectoryInfo.GetFileSystemInfos
+                    Dim dirSysInfo() As System.IO.FileSystemInfo = tmpDirectoryInfo.GetFileSystemInfos
                     If dirSysInfo.Length > 0 Then
                         CopyFolders(0, dirSysInfo, destinationPath & tmpDirectoryInfo.Name & "\")
                     End If
@@ -170,7 +170,7 @@ Namespace IO
                     Dim tmpFile As System.IO.FileInfo
                     tmpFile = fileInfo(fileCount)
                     ' Existing files at the destination are overwritten.
-                    IO.File.Copy(tmpFile.FullName, destinationPath & tmpFile.Name, True)
+                    System.IO.File.Copy(tmpFile.FullName, destinationPath & tmpFile.Name, True)
                 End If
 
                 ' Siblings are walked by recursing with fileCount + 1, so stack depth grows with
@@ -201,15 +201,15 @@ Namespace IO
             ' so callers may pass either form.
             sourcePath = AppendTerminalBackSlash(sourcePath)
 
-            If Not IO.Directory.Exists(sourcePath) Then
+            If Not System.IO.Directory.Exists(sourcePath) Then
                 Exit Sub
             End If
             Try
                 destinationPath = AppendTerminalBackSlash(destinationPath)
-                Dim destInfoDirectoryInfo As New IO.DirectoryInfo(sourcePath)
+                Dim destInfoDirectoryInfo As New System.IO.DirectoryInfo(sourcePath)
                 Dim destInfoFileSystemInfo As System.IO.FileSystemInfo
                 For Each destInfoFileSystemInfo In destInfoDirectoryInfo.GetFileSystemInfos
-                    If TypeOf destInfoFileSystemInfo Is IO.FileInfo Then
+                    If TypeOf destInfoFileSystemInfo Is System.IO.FileInfo Then
                         ' filter holds space-separated Like patterns matched against the
                         ' extension. The default ".*" needs a dot, so files without an extension
                         ' are not copied. Existing files are overwritten.
@@ -217,7 +217,7 @@ Namespace IO
                             CopyFile(destInfoFileSystemInfo.FullName, destinationPath & destInfoFileSystemInfo.Name, True)
                         End If
                     Else
-                        IO.Directory.CreateDirectory(destinationPath & destInfoFileSystemInfo.Name)
+                        System.IO.Directory.CreateDirectory(destinationPath & destInfoFileSystemInfo.Name)
                         ' Subfolders are created even when none of their files pass the filter.
                         CopyDirRecurse(destInfoFileSystemInfo.FullName, destinationPath & destInfoFileSystemInfo.Name, filter)
                     End If
@@ -239,9 +239,9 @@ Namespace IO
 
             ' A missing folder counts as deleted. With recursiveDeletion False a non-empty folder
             ' fails. Failures go to the shared ErrorString, which later failures overwrite.
-            If Not IO.Directory.Exists(dirName) Then Return True
+            If Not System.IO.Directory.Exists(dirName) Then Return True
             Try
-                IO.Directory.Delete(dirName, recursiveDeletion)
+                System.IO.Directory.Delete(dirName, recursiveDeletion)
                 Return True
             Catch ex As Exception
                 ErrorString = "Errors in FilesAndDir.DeleteDir (Deletes a directory with options to delete subdirectories and files recursively)" & vbCrLf & _
@@ -265,10 +265,10 @@ Namespace IO
                 ' errorString only appears in the exception message.
                 If dirName Is Nothing OrElse dirName.Length <= 3 Then Return False
 
-                If IO.Directory.Exists(dirName) Then Return True
-                If IO.File.Exists(dirName) Then Return False
+                If System.IO.Directory.Exists(dirName) Then Return True
+                If System.IO.File.Exists(dirName) Then Return False
 
-                IO.Directory.CreateDirectory(dirName)
+                System.IO.Directory.CreateDirectory(dirName)
                 Return True
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.CreateDir (Содаем папку.)" & vbCrLf & _
@@ -294,7 +294,7 @@ Namespace IO
             ' accessType False tests reading and True tests writing. response gets the exception
             ' message when the open fails, for example while another process has the file open for
             ' writing.
-            If fileName Is Nothing OrElse IO.File.Exists(fileName) = False Then Return False
+            If fileName Is Nothing OrElse System.IO.File.Exists(fileName) = False Then Return False
             Dim fs As System.IO.FileStream = Nothing
             Try
                 If accessType = Read Then
@@ -327,11 +327,11 @@ Namespace IO
         Public Shared Function FileDelete(ByVal fileName As String, _
                                       Optional ByRef errorString As String = "") As Boolean
             Try
-                If IO.File.Exists(fileName) Then
+                If System.IO.File.Exists(fileName) Then
                     ' Resetting attributes to Normal lets read-only or hidden files be deleted. A
                     ' missing file counts as success and clears errorString.
-                    IO.File.SetAttributes(fileName, IO.FileAttributes.Normal)
-                    IO.File.Delete(fileName)
+                    System.IO.File.SetAttributes(fileName, System.IO.FileAttributes.Normal)
+                    System.IO.File.Delete(fileName)
                 End If
                 errorString = ""
                 Return True
@@ -350,11 +350,11 @@ Namespace IO
             Dim fileCount As Integer
 
             Try
-                Dim fileArray() As String = IO.Directory.GetFiles(folderPath)
+                Dim fileArray() As String = System.IO.Directory.GetFiles(folderPath)
 
                 For fileCount = 0 To fileArray.GetUpperBound(0)
 
-                    If IO.Path.GetFileNameWithoutExtension(fileArray(fileCount).IndexOf(killMask)) <> -1 Then
+                    If System.IO.Path.GetFileNameWithoutExtension(fileArray(fileCount).IndexOf(killMask)) <> -1 Then
                         FileDelete(fileArray(fileCount))
                     End If
                 Next
@@ -381,7 +381,7 @@ Namespace IO
 
             ' A missing file gives Nothing rather than an empty array. DEFAULT uses
             ' Encoding.Default.
-            If Not IO.File.Exists(fileName) Then Return Nothing
+            If Not System.IO.File.Exists(fileName) Then Return Nothing
             Dim stEncoding As System.Text.Encoding = System.Text.Encoding.Default
             'Get the type of encoding to be used to load the file
             Select Case coding
@@ -459,7 +459,7 @@ Namespace IO
             Try
                 ' Any failure returns Nothing without details. The caller owns and must close the
                 ' returned stream.
-                Return IO.File.Open(fileName, mode, access, share)
+                Return System.IO.File.Open(fileName, mode, access, share)
             Catch
                 Return Nothing
             End Try
@@ -475,7 +475,7 @@ Namespace IO
             ' Returns "" for a missing file and on any error, with errorString set only in the
             ' error case. encoding reports "Default" or "UTF8" for the reading chosen. The file
             ' itself is read up to four times.
-            If IO.File.Exists(fileName) = False Then Return ""
+            If System.IO.File.Exists(fileName) = False Then Return ""
 
             Try
                 ' Guesses the encoding by comparing the byte count with the character count after
@@ -484,20 +484,20 @@ Namespace IO
                 ' code page. Example: 4 bytes holding two ASCII letters and one two-byte UTF-8
                 ' letter decode to 3 characters, so the counts differ and the UTF-8 round trip
                 ' below decides.
-                Dim sizeFile As Integer = IO.File.ReadAllBytes(fileName).Length - 1
-                Dim sizeFileUtf8 As Integer = IO.File.ReadAllText(fileName, System.Text.Encoding.UTF8).Length - 1
+                Dim sizeFile As Integer = System.IO.File.ReadAllBytes(fileName).Length - 1
+                Dim sizeFileUtf8 As Integer = System.IO.File.ReadAllText(fileName, System.Text.Encoding.UTF8).Length - 1
 
                 If sizeFile = sizeFileUtf8 Then
                     encoding = "Default"
-                    Return IO.File.ReadAllText(fileName, System.Text.Encoding.Default)
+                    Return System.IO.File.ReadAllText(fileName, System.Text.Encoding.Default)
                 Else
                     ' Writes a sibling file named fileName & ".u.bak", replacing any file of that
                     ' name, and deletes it again, so the folder must be writable even for a read.
                     ' Encoding.UTF8 makes the writer put the three-byte preamble at the start of
                     ' this copy.
-                    WriteFile(fileName & ".u.bak", IO.File.ReadAllText(fileName, System.Text.Encoding.UTF8), System.Text.Encoding.UTF8, False)
-                    Dim sizeFileU8Backup As Integer = IO.File.ReadAllText(fileName & ".u.bak", System.Text.Encoding.UTF8).Length - 1
-                    Dim sizeFileBackup As Integer = IO.File.ReadAllBytes(fileName & ".u.bak").Length - 1
+                    WriteFile(fileName & ".u.bak", System.IO.File.ReadAllText(fileName, System.Text.Encoding.UTF8), System.Text.Encoding.UTF8, False)
+                    Dim sizeFileU8Backup As Integer = System.IO.File.ReadAllText(fileName & ".u.bak", System.Text.Encoding.UTF8).Length - 1
+                    Dim sizeFileBackup As Integer = System.IO.File.ReadAllBytes(fileName & ".u.bak").Length - 1
                     FileDelete(fileName & ".u.bak")
                     'воть этот случай не сработает: когда писать файл будет System.Text.Encoding.UTF8, 
                     'а читать его System.Text.Encoding.UTF16
@@ -508,11 +508,11 @@ Namespace IO
                         ' becomes "UTF8".
                         If sizeFile = sizeFileBackup OrElse sizeFileBackup = sizeFile + 3 Then
                             encoding = "UTF8"
-                            Return IO.File.ReadAllText(fileName, System.Text.Encoding.UTF8)
+                            Return System.IO.File.ReadAllText(fileName, System.Text.Encoding.UTF8)
                         End If
                     End If
                     encoding = "Default"
-                    Return IO.File.ReadAllText(fileName, System.Text.Encoding.Default)
+                    Return System.IO.File.ReadAllText(fileName, System.Text.Encoding.Default)
                 End If
 
             Catch ex As Exception
@@ -523,7 +523,7 @@ Namespace IO
 
         Public Shared Function FileToString(ByVal fileName As String, _
                             ByVal encoding As System.Text.Encoding) As String
-            If fileName Is Nothing OrElse IO.File.Exists(fileName) = False Then Return ""
+            If fileName Is Nothing OrElse System.IO.File.Exists(fileName) = False Then Return ""
             Dim fileStream As System.IO.StreamReader = Nothing
 
             Try
@@ -545,7 +545,7 @@ Namespace IO
         Public Shared Function CompareFiles(ByVal fileName1 As String, ByVal fileName2 As String, _
                     Optional ByRef encoding As String = "") As Boolean
 
-            If IO.File.Exists(fileName1) = False OrElse IO.File.Exists(fileName2) = False Then Return False
+            If System.IO.File.Exists(fileName1) = False OrElse System.IO.File.Exists(fileName2) = False Then Return False
             Try
                 ' Both files go through the guessing overload, so decoded text is compared: the
                 ' same text stored in UTF-8 and in the default code page compares equal. encoding
@@ -566,7 +566,7 @@ Namespace IO
         Public Shared Function FileToStringBuilder(ByVal fileName As String, _
                                                          ByVal encoding As System.Text.Encoding) As System.Text.StringBuilder
             ' A missing file gives Nothing here, unlike the "" from FileToString.
-            If fileName Is Nothing OrElse IO.File.Exists(fileName) = False Then Return Nothing
+            If fileName Is Nothing OrElse System.IO.File.Exists(fileName) = False Then Return Nothing
             Try
                 Return New System.Text.StringBuilder(FileToString(fileName, encoding))
             Catch ex As Exception
@@ -637,7 +637,7 @@ Namespace IO
             If fileName Is Nothing OrElse fileName = "" Then
                 Exit Sub
             End If
-            If IO.File.Exists(fileName) = False Then Exit Sub
+            If System.IO.File.Exists(fileName) = False Then Exit Sub
             Dim currentStreams As New SysaLix.Common.IO.Streams
             Try
                 ' StringBuilder.Replace replaces every literal occurrence. An empty search raises
@@ -706,12 +706,12 @@ Namespace IO
 
             If System.IO.File.Exists(fileName) Then
                 ' Clearing the attributes lets a read-only file be overwritten.
-                System.IO.File.SetAttributes(fileName, IO.FileAttributes.Normal)
+                System.IO.File.SetAttributes(fileName, System.IO.FileAttributes.Normal)
             End If
             ' CreateDir refuses paths of three characters or less. For a file directly under a
             ' drive root, or with no folder part, nothing is created and the existing root or
             ' current folder is used.
-            CreateDir(IO.Path.GetDirectoryName(fileName))
+            CreateDir(System.IO.Path.GetDirectoryName(fileName))
 
             Try
                 ' OpenMode.Output creates or truncates the file and writes through the Visual
@@ -743,9 +743,9 @@ Namespace IO
             '...Если файл существует , то сбрасываем в нем все аттрибуты. 
 
             If System.IO.File.Exists(fileName) Then
-                System.IO.File.SetAttributes(fileName, IO.FileAttributes.Normal)
+                System.IO.File.SetAttributes(fileName, System.IO.FileAttributes.Normal)
             End If
-            CreateDir(IO.Path.GetDirectoryName(fileName))
+            CreateDir(System.IO.Path.GetDirectoryName(fileName))
             Dim writer As System.IO.StreamWriter
             Try
                 ' Unlike the first overload, the text is written exactly as given, with no added
@@ -902,11 +902,11 @@ Namespace IO
         Public Shared Function MoveFile(ByVal sourceFileName As String, _
                              ByVal destinationFileName As String) As Boolean
             Try
-                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(destinationFileName))
+                System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(destinationFileName))
                 ' The destination is deleted before the source is checked, so a call with a
                 ' missing source still removes the destination and returns False.
                 FilesAndDir.FileDelete(destinationFileName)
-                If IO.File.Exists(sourceFileName) Then
+                If System.IO.File.Exists(sourceFileName) Then
                     System.IO.File.Move(sourceFileName, destinationFileName)
                     Return True
                 Else
@@ -957,10 +957,10 @@ Namespace IO
             Dim curIndex As Short
             Dim arrFiles() As String
             Try
-                arrFiles = IO.Directory.GetFiles(sourceFolder)
+                arrFiles = System.IO.Directory.GetFiles(sourceFolder)
                 For curIndex = 0 To UBound(arrFiles)
-                    If IO.File.Exists(arrFiles(curIndex)) Then
-                        MoveFile(arrFiles(curIndex), destinationFolder & "\" & IO.Path.GetFileName(arrFiles(curIndex)))
+                    If System.IO.File.Exists(arrFiles(curIndex)) Then
+                        MoveFile(arrFiles(curIndex), destinationFolder & "\" & System.IO.Path.GetFileName(arrFiles(curIndex)))
                     End If
                 Next
             Catch ex As Exception
@@ -988,20 +988,20 @@ Namespace IO
             ' case-sensitive.
             If destinationFileName = sourceFileName Then Return True
             Try
-                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(destinationFileName))
+                System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(destinationFileName))
 
                 ' An existing destination is moved aside to ".bak" before copying and removed
                 ' afterwards, so the copy replaces it whatever overwrite says. If the copy throws,
                 ' the ".bak" is left holding the previous destination. A stale ".bak" from an
                 ' earlier run is deleted first so the move cannot collide with it.
-                If IO.File.Exists(destinationFileName & ".bak") Then
-                    IO.File.Delete(destinationFileName & ".bak")
+                If System.IO.File.Exists(destinationFileName & ".bak") Then
+                    System.IO.File.Delete(destinationFileName & ".bak")
                 End If
-                If IO.File.Exists(destinationFileName) = True Then
-                    IO.File.Move(destinationFileName, destinationFileName & ".bak")
+                If System.IO.File.Exists(destinationFileName) = True Then
+                    System.IO.File.Move(destinationFileName, destinationFileName & ".bak")
                 End If
-                IO.File.Copy(sourceFileName, destinationFileName, overwrite)
-                IO.File.Delete(destinationFileName & ".bak")
+                System.IO.File.Copy(sourceFileName, destinationFileName, overwrite)
+                System.IO.File.Delete(destinationFileName & ".bak")
                 Return True
             Catch ex As Exception
                 Throw New Exception("Error in FilesAndDir.CopyFile " & vbCrLf & _
@@ -1087,7 +1087,7 @@ Namespace IO
 
         Public Shared Function GetFileSize(ByVal fileName As String) As Long
             ' Returns 0 for Nothing or a missing file, the same as for an empty file.
-            If fileName Is Nothing OrElse IO.File.Exists(fileName) = False Then Return 0
+            If fileName Is Nothing OrElse System.IO.File.Exists(fileName) = False Then Return 0
 
             Try
                 Dim aFi As New FileInfo(fileName)
@@ -1141,7 +1141,7 @@ Namespace IO
 
             ' A file path is added as is. Results are appended to the caller's list, which must
             ' not be Nothing.
-            If IO.File.Exists(dirPath) = True Then
+            If System.IO.File.Exists(dirPath) = True Then
                 arrList.Add(dirPath)
                 Return True
             End If
@@ -1182,7 +1182,7 @@ Namespace IO
                                       Optional ByRef errorString As String = "", _
                                       Optional ByRef mask As String = "", _
                                       Optional ByVal isFullPathOrName As Boolean = True) As Boolean
-            If IO.File.Exists(pathName) = True Then
+            If System.IO.File.Exists(pathName) = True Then
                 arrList.Add(pathName)
                 Return True
             End If
@@ -1204,7 +1204,7 @@ Namespace IO
                             If isFullPathOrName Then
                                 arrList.Add(arrFiles(currentIndex))
                             Else
-                                arrList.Add(IO.Path.GetFileName(arrFiles(currentIndex)))
+                                arrList.Add(System.IO.Path.GetFileName(arrFiles(currentIndex)))
                             End If
                         End If
                     Next
@@ -1277,7 +1277,7 @@ Namespace IO
             If System.IO.File.Exists(fileName) Then
                 System.IO.File.Delete(fileName)
             End If
-            Dim pReader As System.IO.BinaryWriter = New System.IO.BinaryWriter(System.IO.File.Open(fileName, IO.FileMode.CreateNew))
+            Dim pReader As System.IO.BinaryWriter = New System.IO.BinaryWriter(System.IO.File.Open(fileName, System.IO.FileMode.CreateNew))
             Dim data As Byte() = New Byte(1023) {} ' считываем файл партиями по 1 Kb 
             Dim count As Integer = 1
             Dim pos As Integer
@@ -1325,7 +1325,7 @@ Namespace IO
                                           Optional ByVal separator As String = " ") As Boolean
 
             Try
-                Dim extension As String = IO.Path.GetExtension(fileName)
+                Dim extension As String = System.IO.Path.GetExtension(fileName)
                 Dim ext() As String
                 ' Pieces are Like patterns (*, ?, #, [ ]) compared with the extension including
                 ' its dot, both upper-cased. Example: ".txt .lo?" accepts "a.LOG". An empty piece,
@@ -1363,8 +1363,8 @@ Namespace IO
                 ' Example: "C:\a\b\f.txt" gives folder "C:\a\b", parent "C:\a" and the result "\b"
                 ' with a leading backslash. For a file at a drive root the parent is Nothing and
                 ' Replace throws, which is wrapped.
-                tmp = IO.Path.GetDirectoryName(fileName)
-                GetParentDirectoryName = IO.Path.GetDirectoryName(tmp)
+                tmp = System.IO.Path.GetDirectoryName(fileName)
+                GetParentDirectoryName = System.IO.Path.GetDirectoryName(tmp)
                 GetParentDirectoryName = tmp.Replace(GetParentDirectoryName, "")
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.GetParentDirectoryName (Из полного пути файла возвращаю только имя родительской папки)" & vbCrLf & _
@@ -1394,7 +1394,7 @@ Namespace IO
                 If fileReference.IndexOf(rootPath) = -1 Then Return fileReference
                 ' An empty fileName gives no "../" prefix.
                 If fileName <> "" Then
-                    currentDirectory = IO.Path.GetDirectoryName(fileName)
+                    currentDirectory = System.IO.Path.GetDirectoryName(fileName)
                     currentDirectory = Mid(currentDirectory, Len(rootPath) + 1)
                 End If
                 For i = 0 To Len(currentDirectory)

@@ -62,7 +62,7 @@ Namespace IO
 		''' <returns>
 		''' StringBuilder
 		''' </returns>
-		Public Function FileToStrBuilder(ByVal fileName As String, ByVal encoding As Text.Encoding) As StringBuilder
+		Public Function FileToStrBuilder(ByVal fileName As String, ByVal encoding As System.Text.Encoding) As StringBuilder
 			If System.IO.File.Exists(fileName) = False Then Return Nothing
 			Dim objStringBuilder As New StringBuilder
 			Dim objStreamReader As System.IO.StreamReader
@@ -128,7 +128,7 @@ Namespace IO
 		''' <param name="fileName">имя файла</param>
 		''' <param name="search">строка, которую ищем</param>
 		''' <param name="replace">строка, на которую заменяем</param>
-		Public Sub ReplaceInFile(ByVal fileName As String, ByVal search As String, ByVal replace As String, ByVal encoding As Text.Encoding)
+		Public Sub ReplaceInFile(ByVal fileName As String, ByVal search As String, ByVal replace As String, ByVal encoding As System.Text.Encoding)
 			If fileName Is Nothing Then Exit Sub
 			If search Is Nothing Then Exit Sub
 			If replace Is Nothing Then Exit Sub
@@ -204,7 +204,7 @@ Namespace IO
 		''' </summary>
 		''' <param name="strBuilder">Tекст: StringBuilder</param>
 		''' <param name="fileName">Куда: string</param> 
-		Public Sub StringBuilderToFile(ByVal strBuilder As StringBuilder, ByVal fileName As String, ByVal encoding As Text.Encoding)
+		Public Sub StringBuilderToFile(ByVal strBuilder As StringBuilder, ByVal fileName As String, ByVal encoding As System.Text.Encoding)
 			If strBuilder Is Nothing OrElse fileName Is Nothing OrElse fileName = "" Then Throw New Exception("Error in Streams.StringBuilderToFile" & vbCrLf & _
 			 "details :" & vbCrLf & _
 			 "strBuilder = " & If(strBuilder Is Nothing, "", strBuilder.ToString) & vbCrLf & _

@@ -1081,16 +1081,16 @@ Namespace RegexExp
                     ' tmpRegexOptionsNumber at the previous value, already ORed in, so it adds
                     ' nothing.
                     Select Case tmpExpress(i).Trim()
-                        Case "RegexOptions.CultureInvariant", "CultureInvariant" : tmpRegexOptionsNumber = Text.RegularExpressions.RegexOptions.CultureInvariant
-                        Case "RegexOptions.ECMAScript", "ECMAScript" : tmpRegexOptionsNumber = Text.RegularExpressions.RegexOptions.ECMAScript
-                        Case ExplicitCapture, "ExplicitCapture" : tmpRegexOptionsNumber = Text.RegularExpressions.RegexOptions.ExplicitCapture
-                        Case IgnoreCase, "IgnoreCase" : tmpRegexOptionsNumber = Text.RegularExpressions.RegexOptions.IgnoreCase
-                        Case IgnorePatternWhitespace, "IgnorePatternWhitespace" : tmpRegexOptionsNumber = Text.RegularExpressions.RegexOptions.IgnorePatternWhitespace
-                        Case Multiline, "Multiline" : tmpRegexOptionsNumber = Text.RegularExpressions.RegexOptions.Multiline
-                        Case Singleline, "Singleline" : tmpRegexOptionsNumber = Text.RegularExpressions.RegexOptions.Singleline
-                        Case RightToLeft, "RightToLeft" : tmpRegexOptionsNumber = Text.RegularExpressions.RegexOptions.RightToLeft
-                        Case Compiled, "Compiled" : tmpRegexOptionsNumber = Text.RegularExpressions.RegexOptions.Compiled
-                        Case "RegexOptions.None", "None" : tmpRegexOptionsNumber = Text.RegularExpressions.RegexOptions.None
+                        Case "RegexOptions.CultureInvariant", "CultureInvariant" : tmpRegexOptionsNumber = System.Text.RegularExpressions.RegexOptions.CultureInvariant
+                        Case "RegexOptions.ECMAScript", "ECMAScript" : tmpRegexOptionsNumber = System.Text.RegularExpressions.RegexOptions.ECMAScript
+                        Case ExplicitCapture, "ExplicitCapture" : tmpRegexOptionsNumber = System.Text.RegularExpressions.RegexOptions.ExplicitCapture
+                        Case IgnoreCase, "IgnoreCase" : tmpRegexOptionsNumber = System.Text.RegularExpressions.RegexOptions.IgnoreCase
+                        Case IgnorePatternWhitespace, "IgnorePatternWhitespace" : tmpRegexOptionsNumber = System.Text.RegularExpressions.RegexOptions.IgnorePatternWhitespace
+                        Case Multiline, "Multiline" : tmpRegexOptionsNumber = System.Text.RegularExpressions.RegexOptions.Multiline
+                        Case Singleline, "Singleline" : tmpRegexOptionsNumber = System.Text.RegularExpressions.RegexOptions.Singleline
+                        Case RightToLeft, "RightToLeft" : tmpRegexOptionsNumber = System.Text.RegularExpressions.RegexOptions.RightToLeft
+                        Case Compiled, "Compiled" : tmpRegexOptionsNumber = System.Text.RegularExpressions.RegexOptions.Compiled
+                        Case "RegexOptions.None", "None" : tmpRegexOptionsNumber = System.Text.RegularExpressions.RegexOptions.None
                     End Select
                     ' Options are ORed: "Multiline, Singleline" gives 2 Or 16 = 18. UInt16 is wide
                     ' enough because the largest listed option, CultureInvariant, is 512.

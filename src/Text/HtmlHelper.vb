@@ -172,21 +172,21 @@ Public Class HtmlHelper
             Dim myArray() As String = findReplace.GetGroupsByNumber(objMatch, 6)
             ' Results are ordered by group number (2, 6, 5, 3, 1, then the span pass), not by
             ' position in the document.
-            aResult = AddArray(aResult, myArray)
+            aResult = Helper.Strings.AddArray(aResult, myArray)
             myArray = findReplace.GetGroupsByNumber(objMatch, 5)
-            aResult = AddArray(aResult, myArray)
+            aResult = Helper.Strings.AddArray(aResult, myArray)
 
             myArray = findReplace.GetGroupsByNumber(objMatch, 3)
-            aResult = AddArray(aResult, myArray)
+            aResult = Helper.Strings.AddArray(aResult, myArray)
 
             myArray = findReplace.GetGroupsByNumber(objMatch, 1)
-            aResult = AddArray(aResult, myArray)
+            aResult = Helper.Strings.AddArray(aResult, myArray)
 
             ' Доделываем для картинок с вставкой затеей <span style="..."></span>
             'ищем все ссылки и выделяем их
             objMatch = findReplace.GetMatchObject("<span>(.*?files/image\w{1,5}\.\w{3,4}).*</span>", False, SysaLix.Common.RegexExp.FindReplace.regexExpOptions.WC)
             myArray = findReplace.GetGroupsByNumber(objMatch, 1)
-            aResult = AddArray(aResult, myArray)
+            aResult = Helper.Strings.AddArray(aResult, myArray)
             For s = 0 To aResult.Length - 1
                 aResult(s) = aResult(s).Replace("<span>", "").Replace("</span>", "")
                 ' The src/background terminators can end on " style=", " width=" or " height=", so
