@@ -4,6 +4,16 @@
 set -u
 cd "$(dirname "$0")"
 dotnet build tests/SysaLixCommon.Tests/SysaLixCommon.Tests.vbproj -nologo -v q -clp:ErrorsOnly || exit 1
+# Stand-ins (stubs/): Mono's shell execute finds "notepad.exe" on PATH, but runs a managed .exe
+# found there as "mono notepad.exe", which opens only from the current folder; so stubs/bin, put
+# on PATH, holds launchers under the programs' names that run the built stand-ins with mono.
+mkdir -p stubs/bin
+for stub in Wzzip winword notepad; do
+  dotnet build stubs/$stub/$stub.vbproj -nologo -v q -clp:ErrorsOnly || exit 1
+  printf '#!/bin/sh\nexec mono "$(dirname "$0")/../%s/bin/Debug/net48/%s.exe" "$@"\n' $stub $stub > stubs/bin/$stub.exe
+  chmod +x stubs/bin/$stub.exe
+done
+export PATH="$PWD/stubs/bin:$PATH"
 packages=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 log=$(mktemp)

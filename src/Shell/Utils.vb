@@ -18,6 +18,7 @@ Namespace Shell
             ' Process.Start returned a process.
             If p IsNot Nothing Then
                 p.Kill()
+                Return True
             End If
         End Function
         Public Shared Function CompressFiles(ByVal options As String, ByVal compressFile As String, ByVal listFile As String, ByVal files As String) As String
@@ -122,6 +123,7 @@ Namespace Shell
                 If isWait AndAlso p IsNot Nothing Then
                     p.WaitForExit()
                 End If
+                Return True
             Catch ex As Exception
                 Throw New Exception("Ошибка в Utils.StartAppAndWait (Ждем окончание процесса, который запустили)" + Chr(13) + Chr(10) + "данные в момент ошибки" + Chr(13) + Chr(10) + _
                                     "fileName(Запускаемый файл, окончание которого ждем) = " + fileName.ToString + Chr(13) + Chr(10) + _
@@ -170,6 +172,7 @@ Namespace Shell
                 newP.StartInfo.RedirectStandardOutput = False
                 newP.StartInfo.WindowStyle = windowStyle
                 newP.Start()
+                Return True
             Catch ex As Exception
                 ' Only ex.Message is kept; the inner exception and its stack trace are dropped.
                 Throw New System.SystemException("Error in ExecuteFile" + Chr(13) + Chr(10) + _
@@ -291,6 +294,7 @@ Namespace Shell
                         p.Kill()
                     End If
                 Next
+                Return True
             Catch ex As Exception
                 Throw New Exception("Ошибка в Utils.KillAllProcess (Убить процесс по имени программы и Заголовку главного окна)" + Chr(13) + Chr(10) + "данные в момент ошибки" + Chr(13) + Chr(10) + _
                                     "nameProcess( Имя программы, как оно появляется Диспетчере задач ) = " + nameProcess.ToString + Chr(13) + Chr(10) + Chr(13) + Chr(10) + _
