@@ -23,10 +23,11 @@ Public Class ShellUtilsTests
         System.IO.Directory.Delete(dir, True)
     End Sub
 
-    ' True once no process of that name is left (a killed process goes within a moment).
-    Private Function AllStopped() As Boolean
+    ' True once count processes of that name run: a started one takes the name a moment after
+    ' Process.Start returns, and a killed one goes a moment after the kill.
+    Private Function Running(ByVal count As Integer) As Boolean
         For i As Integer = 1 To 50
-            If Process.GetProcessesByName(name).Length = 0 Then Return True
+            If Process.GetProcessesByName(name).Length = count Then Return True
             Threading.Thread.Sleep(100)
         Next
         Return False
@@ -46,7 +47,7 @@ Public Class ShellUtilsTests
         Dim watch As Stopwatch = Stopwatch.StartNew()
         Utils.RunAppWaitTimeOut(sleeper, "30", 500)
         Assert.InRange(watch.ElapsedMilliseconds, 490, 10000)
-        Assert.True(AllStopped())
+        Assert.True(Running(0))
     End Sub
 
     <Fact>
@@ -54,9 +55,9 @@ Public Class ShellUtilsTests
         Dim shell As New Utils
         Assert.False(shell.KillProcess())
         Assert.True(shell.StartAppAndWait(sleeper, "30", Constants.WindowStyle.Normal, False))
-        Assert.Single(Process.GetProcessesByName(name))
+        Assert.True(Running(1))
         Assert.True(shell.KillProcess())
-        Assert.True(AllStopped())
+        Assert.True(Running(0))
         Assert.True(shell.StartAppAndWait("/bin/sh", "-c ""exit 0""", Constants.WindowStyle.Normal))
     End Sub
 
@@ -64,14 +65,15 @@ Public Class ShellUtilsTests
     Public Sub KillAllProcessStopsEveryProcessOfTheName()
         Process.Start(sleeper, "30")
         Process.Start(sleeper, "30")
-        Assert.Equal(2, Process.GetProcessesByName(name).Length)
+        Assert.True(Running(2))
         Assert.True(Utils.KillAllProcess(name))
-        Assert.True(AllStopped())
+        Assert.True(Running(0))
     End Sub
 
     <Fact>
     Public Sub FindProcessAndKillProcessMatchNameAndWindowTitle()
         Dim started As Process = Process.Start(sleeper, "30")
+        Assert.True(Running(1))
         Dim title As String = started.MainWindowTitle
         Assert.NotEqual(IntPtr.Zero, Utils.FindProcess(name, title))
         Assert.Equal(IntPtr.Zero, Utils.FindProcess(name, title & " other"))
@@ -80,7 +82,7 @@ Public Class ShellUtilsTests
         Assert.False(Utils.KillProcess(name, title & " other", 100, True))
         Assert.False(started.HasExited)
         Utils.KillProcess(name, title, 100, True)
-        Assert.True(AllStopped())
+        Assert.True(Running(0))
     End Sub
 
     <Fact>
