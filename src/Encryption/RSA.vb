@@ -97,8 +97,6 @@ Namespace Encryption
                 sFuncName = System.Reflection.MethodBase.GetCurrentMethod().Name
                 Throw New Exception(Strings.ErrorIn + sFuncName + " " + Strings.TTEncrypt + vbCrLf + Strings.ErrorDetails + "publicKey = " + publicKey.ToString + vbCrLf + FixIt.ErrorDetails(ex))
             End Try
-
-            rsaProvider.Clear()
         End Function
         ''' <summary>
         ''' Expects key XML with private parameters. Errors are shown in a message box and return
@@ -122,8 +120,6 @@ Namespace Encryption
             Catch ex As Exception
                 MsgBox(ex.Message)
                 Return ""
-            Finally
-                rsaProvider.Clear()
             End Try
         End Function
 
