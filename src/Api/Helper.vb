@@ -192,7 +192,7 @@ Public Class Helper
                 Try
                     ' There are security attributes, so get them
                     If GetFileSecurityW(StrPtr(sourceFile), CInt(SecInfo), mSecurity(0),
-                                        nLengthNeeded, nLengthNeeded) <> 0 Then
+                                        nLengthNeeded, nLengthNeeded) = 0 Then
 
                         Throw New System.ComponentModel.Win32Exception(Marshal.GetLastWin32Error())
 
@@ -203,6 +203,7 @@ Public Class Helper
                     Throw New Exception()
 
                 End Try
+                Return SetFileSecurityW(StrPtr(destFile), CInt(SecInfo), mSecurity(0)) <> 0
 
             End If
 
