@@ -4,6 +4,18 @@
 set -u
 cd "$(dirname "$0")"
 dotnet build tests/SysaLixCommon.Tests/SysaLixCommon.Tests.vbproj -nologo -v q -clp:ErrorsOnly || exit 1
+# The SQL Server stand-in on a free loopback port (tests read it from SYSALIX_SQL_PORT), stopped at exit.
+dotnet build stubs/SqlServer/SqlServer.vbproj -nologo -v q -clp:ErrorsOnly || exit 1
+sql_pid=
+trap 'if [ -n "$sql_pid" ]; then kill "$sql_pid" 2>/dev/null; fi' EXIT
+for attempt in 1 2 3 4 5; do
+  export SYSALIX_SQL_PORT=$((20000 + RANDOM % 40000))
+  (: </dev/tcp/127.0.0.1/$SYSALIX_SQL_PORT) 2>/dev/null && continue
+  mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe "$SYSALIX_SQL_PORT" >/dev/null &
+  sql_pid=$!
+  while kill -0 "$sql_pid" 2>/dev/null && ! (: </dev/tcp/127.0.0.1/$SYSALIX_SQL_PORT) 2>/dev/null; do sleep 0.2; done
+  kill -0 "$sql_pid" 2>/dev/null && break
+done
 packages=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 log=$(mktemp)
