@@ -155,8 +155,8 @@ Namespace IO
                                                ByVal destinationPath As String)
             Try
                 ' An entry with an empty Extension is treated as a folder and any other entry as a
-                ' file. destinationPath must already end with a backslash because names are
-                ' appended directly.
+                ' file. destinationPath must already end with a directory separator because names
+                ' are appended directly.
                 If fileInfo(fileCount).Extension = "" Then
                     Dim tmpDirectoryInfo As System.IO.DirectoryInfo = fileInfo(fileCount)
 
@@ -164,7 +164,7 @@ Namespace IO
 
                     Dim dirSysInfo() As System.IO.FileSystemInfo = tmpDirectoryInfo.GetFileSystemInfos
                     If dirSysInfo.Length > 0 Then
-                        CopyFolders(0, dirSysInfo, destinationPath & tmpDirectoryInfo.Name & "\")
+                        CopyFolders(0, dirSysInfo, destinationPath & tmpDirectoryInfo.Name & System.IO.Path.DirectorySeparatorChar)
                     End If
                 Else
                     Dim tmpFile As System.IO.FileInfo
@@ -197,8 +197,8 @@ Namespace IO
                                           Optional ByVal filter As String = ".*", _
                                           Optional ByVal isOverWrite As Boolean = True)
 
-            ' A missing source folder is skipped silently. Both paths get one trailing backslash,
-            ' so callers may pass either form.
+            ' A missing source folder is skipped silently. Both paths get one trailing directory
+            ' separator, so callers may pass either form.
             sourcePath = AppendTerminalBackSlash(sourcePath)
 
             If Not System.IO.Directory.Exists(sourcePath) Then
@@ -354,7 +354,7 @@ Namespace IO
 
                 For fileCount = 0 To fileArray.GetUpperBound(0)
 
-                    If System.IO.Path.GetFileNameWithoutExtension(fileArray(fileCount).IndexOf(killMask)) <> -1 Then
+                    If System.IO.Path.GetFileNameWithoutExtension(fileArray(fileCount)).IndexOf(killMask) <> -1 Then
                         FileDelete(fileArray(fileCount))
                     End If
                 Next
@@ -937,7 +937,7 @@ Namespace IO
                 ' Opening the source for read and write keeps other processes from writing to it
                 ' while it is copied.
                 chkStream = New System.IO.FileStream(sourceFileName, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite)
-                WriteStreamToFile(chkStream, destinationFileName)
+                If WriteStreamToFile(chkStream, destinationFileName) <> "" Then Return False
                 chkStream.Close()
                 ' If the source cannot be deleted, the copy is removed again, so the file stays
                 ' only at the source. Any exception returns False.
@@ -960,9 +960,10 @@ Namespace IO
                 arrFiles = System.IO.Directory.GetFiles(sourceFolder)
                 For curIndex = 0 To UBound(arrFiles)
                     If System.IO.File.Exists(arrFiles(curIndex)) Then
-                        MoveFile(arrFiles(curIndex), destinationFolder & "\" & System.IO.Path.GetFileName(arrFiles(curIndex)))
+                        MoveFile(arrFiles(curIndex), destinationFolder & System.IO.Path.DirectorySeparatorChar & System.IO.Path.GetFileName(arrFiles(curIndex)))
                     End If
                 Next
+                Return True
             Catch ex As Exception
                 Throw New Exception(ErrorDetails(ex))
             Finally
@@ -1153,7 +1154,7 @@ Namespace IO
                 For currentIndex = 0 To arrFiles.GetUpperBound(0)
                     arrList.Add(arrFiles(currentIndex))
                 Next
-                If isRecursion = IsRecursion.FalseRecursion Then Exit Function
+                If isRecursion = IsRecursion.FalseRecursion Then Return True
                 If Not System.IO.Directory.Exists(dirPath) Then Exit Function
                 arrDirs = System.IO.Directory.GetDirectories(dirPath)
                 Dim currentDir As String
@@ -1209,13 +1210,13 @@ Namespace IO
                         End If
                     Next
                 Next
-                If isRecursion = IsRecursion.FalseRecursion Then Exit Function
+                If isRecursion = IsRecursion.FalseRecursion Then Return True
                 If Not System.IO.Directory.Exists(pathName) Then Exit Function
                 arrDirs = System.IO.Directory.GetDirectories(pathName)
 
                 Dim currentDir As String
                 For Each currentDir In arrDirs
-                    FilesAndDir.GetFilesListRecursion(currentDir, arrList, FilesAndDir.IsRecursion.TrueRecursion, filter, errorString)
+                    FilesAndDir.GetFilesListByFilter(currentDir, arrList, FilesAndDir.IsRecursion.TrueRecursion, filter, errorString, mask, isFullPathOrName)
                 Next
                 Return True
             Catch ex As Exception
@@ -1244,7 +1245,7 @@ Namespace IO
                 For currentIndex = 0 To arrFiles.GetUpperBound(0)
                     arrList.Add(arrFiles(currentIndex))
                 Next
-                If isRecursion = IsRecursion.FalseRecursion Then Exit Function
+                If isRecursion = IsRecursion.FalseRecursion Then Return True
                 If Not System.IO.Directory.Exists(dirPath) Then Exit Function
                 arrDirs = System.IO.Directory.GetDirectories(dirPath)
                 Dim currentDir As String
@@ -1447,9 +1448,9 @@ Namespace IO
 
 #Region "AppendTerminalBackSlash"
         Public Shared Function AppendTerminalBackSlash(ByVal folderPath As String) As String
-            ' Any run of trailing backslashes becomes one: "C:\a\\" gives "C:\a\". An empty string
-            ' gives "\". Nothing throws.
-            Return (folderPath.TrimEnd(CChar("\")) & "\")
+            ' Any run of trailing directory separators (backslashes on Windows) becomes one:
+            ' "C:\a\\" gives "C:\a\". An empty string gives one separator. Nothing throws.
+            Return (folderPath.TrimEnd(System.IO.Path.DirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar)
         End Function
 
 #End Region
