@@ -94,10 +94,10 @@ Namespace FileSystemWatcher
         stream = New FileStream(sourceFileName, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
         ' An empty source is not copied. Finally then deletes it because its size is 0.
         If stream.Length = 0 Then Return False
-        IO.FilesAndDir.WriteStreamToFile(stream, destinationFileName)
+        If IO.FilesAndDir.WriteStreamToFile(stream, destinationFileName) <> "" Then Return False
 
-        ' Truncating only after the copy lets Finally delete the source. If the copy throws, the
-        ' source keeps its content and stays in place.
+        ' Truncating only after the copy lets Finally delete the source. If the copy throws or
+        ' reports a failure, the source keeps its content and stays in place.
         stream.SetLength(0)
         stream.Close()
         Return True
