@@ -123,6 +123,9 @@ Public Class FilesAndDirTests
         err = ""
         Assert.False(FilesAndDir.WriteFile(d, "x", utf8, False, err))
         Assert.NotEqual("", err)
+        err = ""
+        Assert.False(FilesAndDir.WriteFile(d, "x", err))
+        Assert.NotEqual("", err)
     End Sub
 
     ' L8
@@ -304,6 +307,8 @@ Public Class FilesAndDirTests
     <Fact>
     Public Sub PathTextHelpers()
         Assert.Equal("/b", FilesAndDir.GetParentDirectoryName("/r/a/b/f.txt"))
+        ' The "/" lets Mono's GetDirectoryName cut off the file name; the "\" after the root are counted.
+        Assert.Equal("../../img/x.png", FilesAndDir.GetRelativePathFromCurrentFile("C:\site\a\b/page.htm", "C:\site\img\x.png", "C:\site"))
         Assert.Equal("img/x.png", FilesAndDir.GetRelativePathFromCurrentFile("", "C:\site\img\x.png", "C:\site"))
         Assert.Equal("D:\x.png", FilesAndDir.GetRelativePathFromCurrentFile("", "D:\x.png", "C:\site"))
         Assert.Equal("", FilesAndDir.GetRelativePathFromCurrentFile("", "C:\site\x.png", ""))
