@@ -102,7 +102,7 @@ Public Class Sort
         ' exactly when a swap happened.
         While flag
             flag = False
-            For j = 0 To (numLength - sortStep) - 1
+            For j = intLoIndex To intLoIndex + (numLength - sortStep) - 1
                 ' String ">" follows the Option Compare setting in effect.
                 If a(j) > a(j + 1) Then
                     flag = Swap(a(j), a(j + 1))
@@ -132,7 +132,7 @@ Public Class Sort
         Dim sortStep As Integer = 1
         While flag
             flag = False
-            For j = 0 To (numLength - sortStep) - 1
+            For j = intLoIndex To intLoIndex + (numLength - sortStep) - 1
                 If a(j) > a(j + 1) Then
                     flag = Swap(a(j), a(j + 1))
                 End If
