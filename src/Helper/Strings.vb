@@ -296,7 +296,7 @@ Public Class Strings
                 Else
                     arrKey = array(i)
                     If Not hashTable.ContainsKey(arrKey) Then
-                        hashTable.Add(arrKey, arrValue)
+                        hashTable.Add(arrKey, arrKey)
                     End If
                 End If
             Next
@@ -309,7 +309,7 @@ Public Class Strings
     ''' массив строк преобразуем в массив строк
     Public Shared Function ArrayListToArray(arrList As ArrayList) As String()
         If arrList.Count < 1 Then Return Nothing
-        Dim arrString(arrList.Count) As String
+        Dim arrString(arrList.Count - 1) As String
         Dim i As Int16
         Try
             For i = 0 To arrList.Count - 1
@@ -505,9 +505,10 @@ Public Class Strings
         ' character count. For example, "abc" has 3 bytes, upper bound 2, and 3 >= 2, so it is
         ' returned as is.
         If buffer.Length >= bytes.GetUpperBound(0) Then Return buffer
+        ReDim Preserve bytes(bytes.Length) 'a zero byte after the end, for the look-ahead below
         'коды возможных входных байт
         Try
-            For i = 0 To bytes.GetUpperBound(0) Step 1
+            For i = 0 To bytes.GetUpperBound(0) - 1 Step 1
                 ' Dispatch on the lead byte. Each match consumes its continuation bytes by
                 ' advancing i, so the loop resumes after the whole sequence.
                 Select Case bytes(i)
@@ -675,8 +676,7 @@ Public Class Strings
             Next
             Return s
         Catch ex As Exception
-            ' Any exception, including reading past the last byte after a lead byte, returns ""
-            ' and leaves the details in errorString.
+            ' Any exception returns "" and leaves the details in errorString.
             errorString = FixIt.ErrorDetails(ex)
             Return ""
         End Try
@@ -786,11 +786,11 @@ Public Class Strings
                 If number >= 192 Then
                     If number >= 240 Then 'p
                         ' Codes 240 and above move down by 16, and codes 192 to 239 move down by
-                        ' 64. For example, code 200 becomes 136. Replace changes every occurrence
-                        ' of that character in the string, not only the one at Counter.
-                        input = input.Replace(input.Substring(Counter, 1), Chr(number - 16))
+                        ' 64. For example, code 200 becomes 136. Only the character at Counter
+                        ' changes.
+                        Mid(input, Counter + 1, 1) = Chr(number - 16)
                     Else
-                        input = input.Replace(input.Substring(Counter, 1), Chr(number - 64))
+                        Mid(input, Counter + 1, 1) = Chr(number - 64)
                     End If
                 End If
             Next
