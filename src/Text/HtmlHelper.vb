@@ -9,10 +9,10 @@ Public Class HtmlHelper
     ''' Capture groups by position: 1 is the url inside background-image:url('...'), 2 the word src
     ''' or background, 3 its value, 5 the word href, 6 its value. Groups 4 and 7 are the terminators
     ''' nested in 3 and 6. Values in 3 and 6 include their terminator (a quote and space, "&gt;",
-    ''' "#", a newline, or a following height=/width=/style=), which GetRefFromHtml trims off
+    ''' "#", a newline, or a following height=/width=/style=/border=), which GetRefFromHtml trims off
     ''' afterwards.
     ''' </summary>
-    Public Const HtmlReference As String = "background-image:\surl\('(.*?)'\)|\s(src|background)\s*=\s*(.*?(\n|""\s|'\s|>|\sheight=|\swidth=|\sstyle=|sborder=))|\s(href)\s*=\s*(.*?(\#|"".*?""|""\s|'\s|>|\sh|\sw))"
+    Public Const HtmlReference As String = "background-image:\surl\('(.*?)'\)|\s(src|background)\s*=\s*(.*?(\n|""\s|'\s|>|\sheight=|\swidth=|\sstyle=|\sborder=))|\s(href)\s*=\s*(.*?(\#|"".*?""|""\s|'\s|>|\sh|\sw))"
 #Region " Public Methods "
     ''' <summary>
     ''' Writes only the opening tag; the caller writes the matching close.
@@ -151,7 +151,7 @@ Public Class HtmlHelper
         InternalBookMark
     End Enum
     ''' <summary>
-    ''' The group numbers 1, 2, 3, 5 and 6 read below are tied to HtmlReference. A custom regex must
+    ''' The group numbers 1, 3 and 6 read below are tied to HtmlReference. A custom regex must
     ''' put the same data in the same group numbers, and adding a group early in HtmlReference
     ''' shifts them all. Entries that are filtered out are set to "" rather than removed, so callers
     ''' must skip empty strings.
@@ -168,15 +168,10 @@ Public Class HtmlHelper
 
             ' погружаем тень с фоном из css стиля
             objMatch = findReplace.GetMatchObject(regex, True, SysaLix.Common.RegexExp.FindReplace.regexExpOptions.CMSWC)
-            aResult = findReplace.GetGroupsByNumber(objMatch, 2)
+            aResult = findReplace.GetGroupsByNumber(objMatch, 3)
             Dim myArray() As String = findReplace.GetGroupsByNumber(objMatch, 6)
-            ' Results are ordered by group number (2, 6, 5, 3, 1, then the span pass), not by
-            ' position in the document.
-            aResult = Helper.Strings.AddArray(aResult, myArray)
-            myArray = findReplace.GetGroupsByNumber(objMatch, 5)
-            aResult = Helper.Strings.AddArray(aResult, myArray)
-
-            myArray = findReplace.GetGroupsByNumber(objMatch, 3)
+            ' Results are ordered by group (3, 6, 1, then the span pass), not by position in
+            ' the document.
             aResult = Helper.Strings.AddArray(aResult, myArray)
 
             myArray = findReplace.GetGroupsByNumber(objMatch, 1)
