@@ -257,7 +257,6 @@ Namespace RegexExp
                 expMatch = expMatch.NextMatch()
             End While
             RaiseEvent ParseFinished()
-            m_TextToParse = CStr(1)
         End Sub
 #End Region
 
