@@ -582,11 +582,11 @@ Public Class Strings
                         End If
                         If bytes(i + 1) = 185 Then : sTmp = "щ" : i = i + 1 'щ small
                         End If
-                        If bytes(i + 1) = 188 Then : sTmp = "ъ" : i = i + 1 'ъ small
+                        If bytes(i + 1) = 186 Then : sTmp = "ъ" : i = i + 1 'ъ small
                         End If
                         If bytes(i + 1) = 187 Then : sTmp = "ы" : i = i + 1 'ы small
                         End If
-                        If bytes(i + 1) = 186 Then : sTmp = "ь" : i = i + 1 'ь small
+                        If bytes(i + 1) = 188 Then : sTmp = "ь" : i = i + 1 'ь small
                         End If
                         If bytes(i + 1) = 189 Then : sTmp = "э" : i = i + 1 'э small
                         End If
@@ -600,9 +600,9 @@ Public Class Strings
                         End If
                         If bytes(i + 1) = 146 Then : sTmp = "Р" : i = i + 1 'Р captial
                         End If
-                        If bytes(i + 1) = 154 Then : sTmp = "Ъ" : i = i + 1 'Ъ captial
+                        If bytes(i + 1) = 153 Then : sTmp = "Ъ" : i = i + 1 'Ъ captial
                         End If
-                        If bytes(i + 1) = 153 Then : sTmp = "Ь" : i = i + 1 'Ь captial
+                        If bytes(i + 1) = 154 Then : sTmp = "Ь" : i = i + 1 'Ь captial
                         End If
                         If bytes(i + 1) = 156 Then : sTmp = "Э" : i = i + 1 'Э captial
                         End If

@@ -142,11 +142,15 @@ Public Class StringsTests
     End Sub
 
     <Fact>
-    Public Sub UTF8CyrToWinCyrMapsLettersUpToTheLastByte()
+    Public Sub UTF8CyrToWinCyrRepairsDosTextReadAsWindows1251()
         InRussianCulture(
             Sub()
+                ' The alphabet (no Ё) in code page 866 read as 1251; Я at the end is a mapped letter
+                ' whose check is followed by more checks of the next byte.
+                Dim alphabet As String = "x абвгдежзийклмнопрстуфхцчшщъыьэюя АБВГДЕЖЗИЙКЛМНОПРСТУФХЦЧШЩЪЫЬЭЮЯ"
+                Dim misread As String = System.Text.Encoding.GetEncoding(1251).GetString(System.Text.Encoding.GetEncoding(866).GetBytes(alphabet))
                 Dim errorText As String = ""
-                Assert.Equal("аxВ", S.UTF8CyrToWinCyr(ChrW(&HA0) & "x" & ChrW(&H201A), errorText))
+                Assert.Equal(alphabet, S.UTF8CyrToWinCyr(misread, errorText))
                 Assert.Equal("", errorText)
                 Assert.Equal("abc", S.UTF8CyrToWinCyr("abc"))
             End Sub)
