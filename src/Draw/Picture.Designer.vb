@@ -1,4 +1,5 @@
 Namespace Draw
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class Picture
     Inherits System.Windows.Forms.Form
 

@@ -174,7 +174,7 @@ Public Class Strings
     Public Shared Function FillComboByKey(ByRef combo As ComboBox, ByRef appConfigFile As String, key As String, Optional separator As String = "|") As Boolean
         Dim objConfig As New XML.AppSettings(appConfigFile, "appSettings")
         Try
-            FillCombo(combo, objConfig.GetValue(key), separator)
+            Return FillCombo(combo, objConfig.GetValue(key), separator)
         Catch ex As Exception
             ' On failure, the caller's appConfigFile variable receives the error text in place of
             ' the path.

@@ -40,14 +40,14 @@ Public Class ErrorForm
          ' giving %APPDATA%\Shop\Shop.exe.config.
          parts = configFileName.Split(CChar(","))
          configFileName = _
-             FilesAndDir.GetEnvironmentInfo("APPDATA", "") & _
-               "\" & parts(0) & "\" & parts(0) & ".exe.config"
+             System.IO.Path.Combine(FilesAndDir.GetEnvironmentInfo("APPDATA", ""), _
+               parts(0), parts(0) & ".exe.config")
       Catch ex As Exception
          ' File.Exists("") is False, so no config file is read.
          configFileName = ""
       End Try
 
-      appGuidFromConfigFile = ""
+      appGuidFromConfigFile = Wrapper.appConfigFile
 
       'is there a config file ?
       If System.IO.File.Exists(configFileName) = False Then

@@ -107,6 +107,8 @@ Namespace XML
         End Sub
 
         Private Sub AppConfigForm_Closing(ByVal sender As Object, ByVal e As CancelEventArgs) Handles MyBase.Closing
+            ' Position and size are written before the settings are unloaded; the next Load reads them.
+            Me.FormParameters(FormOptions.Save)
             ''Dispose form and objects
             UnloadConfigSettings(True)
         End Sub
@@ -136,6 +138,8 @@ Namespace XML
                     config.Add(Me.Name + "Height", Me.Height.ToString, "", "")
                     config.Add(Me.Name + "TopMost", Me.TopMost.ToString, "", "")
                 Case FormOptions.Load       ''------------------------------ восстанавливаем расположение и размер формы (из config файла) ----------------| 
+                    ' Mono centres a CenterScreen form after Load, which would undo the position set here.
+                    Me.StartPosition = FormStartPosition.Manual
                     Try
                         Try
                             ' A missing or unreadable TopMost value falls back to False without a
@@ -510,6 +514,16 @@ Namespace XML
         End Sub
 
         Private Sub prepareHelp()
+            ' Any failure leaves the designer placeholder texts in place.
+            Try
+                Me.Text = Common.Strings.AppConfigForm
+                cmdUndo.Text = Common.Strings.cmdUndo
+                ToolTip.SetToolTip(cmdUndo, Common.Strings.TTcmdUndo)
+                cmdUpdate.Text = Common.Strings.cmdUpdate
+                ToolTip.SetToolTip(cmdUpdate, Common.Strings.TTcmdUpdate)
+                ToolTip.SetToolTip(lvSettings, Common.Strings.TTlvSettings)
+            Catch ex As Exception
+            End Try
         End Sub
 
         Private Sub listViewClick(ByVal row As Integer)

@@ -78,7 +78,13 @@ Namespace XML
             If item Is Nothing Then
                 item = document.CreateElement("add")
                 item.SetAttribute("key", setting.Key)
-                Section(True).AppendChild(item)
+                ' On its own line before the section's closing tag, as AppConfigForm's comment
+                ' search needs white space before each <add.
+                Dim node As XmlElement = Section(True)
+                Dim tail As XmlNode = node.LastChild
+                If tail Is Nothing OrElse tail.NodeType <> XmlNodeType.Whitespace Then tail = node.AppendChild(document.CreateWhitespace(Environment.NewLine & "  "))
+                node.InsertBefore(document.CreateWhitespace(Environment.NewLine & "    "), tail)
+                node.InsertBefore(item, tail)
             End If
             item.SetAttribute("value", setting.Value)
             Changes()
