@@ -221,8 +221,10 @@ Public Class ErrorForm
     Private Sub ErrorForm_KeyUp(ByVal sender As System.Object, _
                                 ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         If e.KeyCode = Keys.Escape Then
-            ' KeyPreview is True, so the form sees Escape before the focused control.
-            Call ErrorForm_Closed(CStr(""), CType(Nothing, EventArgs))
+            ' KeyPreview is True, so the form sees Escape before the focused control. Close raises
+            ' Closed, whose handler disposes the form (disposing it here, inside the key event,
+            ' left the caller's window disabled after ShowDialog on Mono).
+            Me.Close()
         End If
     End Sub
 
