@@ -8,8 +8,7 @@ Public Class AppConfigFormTests
         Directory.CreateDirectory(dir)
         Dim file As String = Path.Combine(dir, "Shop.exe.config")
         System.IO.File.WriteAllText(file, "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf & "<configuration>" & vbLf & _
-            "  <appSettings>" & vbLf & "    <!-- ""Port"" main port -->" & vbLf & "    <add key=""Port"" value=""8080"" />" & vbLf & _
-            "  </appSettings>" & vbLf & "</configuration>")
+            "  <appSettings>" & vbLf & "    <!-- ""Port"" main port -->" & vbLf & "    <add key=""Port"" value=""8080"" /></appSettings>" & vbLf & "</configuration>")
         Return file
     End Function
 
