@@ -40,14 +40,14 @@ Public Class ErrorForm
          ' giving %APPDATA%\Shop\Shop.exe.config.
          parts = configFileName.Split(CChar(","))
          configFileName = _
-             FilesAndDir.GetEnvironmentInfo("APPDATA", "") & _
-               "\" & parts(0) & "\" & parts(0) & ".exe.config"
+             System.IO.Path.Combine(FilesAndDir.GetEnvironmentInfo("APPDATA", ""), _
+               parts(0), parts(0) & ".exe.config")
       Catch ex As Exception
          ' File.Exists("") is False, so no config file is read.
          configFileName = ""
       End Try
 
-      appGuidFromConfigFile = ""
+      appGuidFromConfigFile = Wrapper.appConfigFile
 
       'is there a config file ?
       If System.IO.File.Exists(configFileName) = False Then
@@ -221,8 +221,10 @@ Public Class ErrorForm
     Private Sub ErrorForm_KeyUp(ByVal sender As System.Object, _
                                 ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         If e.KeyCode = Keys.Escape Then
-            ' KeyPreview is True, so the form sees Escape before the focused control.
-            Call ErrorForm_Closed(CStr(""), CType(Nothing, EventArgs))
+            ' KeyPreview is True, so the form sees Escape before the focused control. Close raises
+            ' Closed, whose handler disposes the form (disposing it here, inside the key event,
+            ' left the caller's window disabled after ShowDialog on Mono).
+            Me.Close()
         End If
     End Sub
 
