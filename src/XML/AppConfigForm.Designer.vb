@@ -101,14 +101,13 @@ Namespace XML
             '
             'cmdAddNew
             '
-            Me.cmdAddNew.Enabled = False
+            Me.cmdAddNew.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
             Me.cmdAddNew.FlatStyle = System.Windows.Forms.FlatStyle.System
-            Me.cmdAddNew.Location = New System.Drawing.Point(328, 104)
+            Me.cmdAddNew.Location = New System.Drawing.Point(216, 248)
             Me.cmdAddNew.Name = "cmdAddNew"
-            Me.cmdAddNew.Size = New System.Drawing.Size(140, 23)
+            Me.cmdAddNew.Size = New System.Drawing.Size(80, 23)
             Me.cmdAddNew.TabIndex = 15
             Me.cmdAddNew.Text = "&Add New Item"
-            Me.cmdAddNew.Visible = False
             '
             'lblSettingValue
             '
@@ -143,7 +142,6 @@ Namespace XML
             '
             Me.txtSettingKey.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                         Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-            Me.txtSettingKey.Enabled = False
             Me.txtSettingKey.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(204, Byte))
             Me.txtSettingKey.Location = New System.Drawing.Point(72, 192)
             Me.txtSettingKey.Name = "txtSettingKey"
@@ -201,7 +199,7 @@ Namespace XML
             Me.lblMessage.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
             Me.lblMessage.Location = New System.Drawing.Point(8, 248)
             Me.lblMessage.Name = "lblMessage"
-            Me.lblMessage.Size = New System.Drawing.Size(288, 23)
+            Me.lblMessage.Size = New System.Drawing.Size(200, 23)
             Me.lblMessage.TabIndex = 26
             Me.lblMessage.Text = "lblMessage"
             '

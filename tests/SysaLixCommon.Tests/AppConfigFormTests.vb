@@ -32,9 +32,6 @@ Public Class AppConfigFormTests
             list.Items(0).Selected = True
             Assert.Equal({"Port", "8080", "main port"}, {key.Text, value.Text, comment.Text})
 
-            ' The designer hides Add New Item; a caller that shows it can add.
-            add.Visible = True
-            add.Enabled = True
             key.Text = "Host" : value.Text = "localhost" : comment.Text = "server name"
             add.PerformClick()
             Assert.Matches("<!-- ""Host"" server name -->\s*<add key=""Host"" value=""localhost"" />", System.IO.File.ReadAllText(file))
