@@ -17,7 +17,9 @@ export PATH="$PWD/stubs/bin:$PATH"
 # The SQL Server stand-in on a free loopback port (tests read it from SYSALIX_SQL_PORT), stopped at exit.
 dotnet build stubs/SqlServer/SqlServer.vbproj -nologo -v q -clp:ErrorsOnly || exit 1
 sql_pid=
-trap 'if [ -n "$sql_pid" ]; then kill "$sql_pid" 2>/dev/null; fi' EXIT
+# The registry tests write to Mono's registry store in a temp folder, removed at exit.
+export MONO_REGISTRY_PATH=$(mktemp -d)
+trap 'if [ -n "$sql_pid" ]; then kill "$sql_pid" 2>/dev/null; fi; rm -rf "$MONO_REGISTRY_PATH"' EXIT
 for attempt in 1 2 3 4 5; do
   export SYSALIX_SQL_PORT=$((20000 + RANDOM % 40000))
   (: </dev/tcp/127.0.0.1/$SYSALIX_SQL_PORT) 2>/dev/null && continue

@@ -12,17 +12,9 @@ Public Class DeserializeSample
 End Class
 
 Public Class DeserializeTests
-    Implements IDisposable
-    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
+    Inherits TempFolderTest
+
     Private ReadOnly sample As New DeserializeSample With {.Name = "Ёж", .Count = 3}
-
-    Public Sub New()
-        Directory.CreateDirectory(dir)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(dir, True)
-    End Sub
 
     Private Function Serialized(formatter As IFormatter) As Byte()
         Using stream As New MemoryStream()

@@ -2,17 +2,7 @@ Imports System.IO
 Imports H = SysaLix.Common.DevEnv.Helper
 
 Public Class DevEnvHelperTests
-    Implements IDisposable
-
-    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
-
-    Public Sub New()
-        Directory.CreateDirectory(dir)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(dir, True)
-    End Sub
+    Inherits TempFolderTest
 
     Private Shared Function Crlf(ParamArray lines() As String) As String
         Return String.Join(vbCrLf, lines)

@@ -1,22 +1,13 @@
 Imports SysaLix.Common.IO
 
 Public Class FilesAndDirTests
-    Implements IDisposable
+    Inherits TempFolderTest
 
-    Private ReadOnly d As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid.ToString("N"))
     Private ReadOnly utf8 As New System.Text.UTF8Encoding(False)
-
-    Public Sub New()
-        System.IO.Directory.CreateDirectory(d)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        System.IO.Directory.Delete(d, True)
-    End Sub
 
     ' Path of name under the test's folder; with text, the file is first written as UTF-8 without BOM.
     Private Function P(ByVal name As String, Optional ByVal text As String = Nothing) As String
-        Dim f As String = System.IO.Path.Combine(d, name)
+        Dim f As String = System.IO.Path.Combine(dir, name)
         If text IsNot Nothing Then
             System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(f))
             System.IO.File.WriteAllText(f, text, utf8)
@@ -53,7 +44,7 @@ Public Class FilesAndDirTests
         Using r As New System.IO.StreamReader(f)
             Assert.Equal("a" & vbCrLf & "b" & vbCr & "c", FilesAndDir.StreamWinToString(r))
         End Using
-        ' A missing file gives "" here, Nothing from the builder and array forms.
+        ' A missing file gives "" here, Nothing from the builder and array forms."" here, Nothing from the builder and array forms.
         Assert.Equal("", FilesAndDir.FileToString(P("none.txt")))
         Assert.Null(FilesAndDir.FileToStringBuilder(P("none.txt"), System.Text.Encoding.UTF8))
         Assert.Null(FilesAndDir.FileToArray(P("none.txt")))
@@ -76,7 +67,7 @@ Public Class FilesAndDirTests
         System.IO.File.WriteAllBytes(mixed, {&HD0, &HB1, &HE0})
         FilesAndDir.FileToString(mixed, "", enc)
         Assert.Equal("Default", enc)
-        Assert.Equal(4, System.IO.Directory.GetFiles(d).Length)
+        Assert.Equal(4, System.IO.Directory.GetFiles(dir).Length)
         ' CompareFiles compares the decoded texts.
         Assert.True(FilesAndDir.CompareFiles(P("u.txt"), bom))
         Assert.False(FilesAndDir.CompareFiles(P("u.txt"), P("ascii.txt")))
@@ -121,10 +112,10 @@ Public Class FilesAndDirTests
         Assert.False(FilesAndDir.WriteEncodedFile(P("none/w.txt"), "x", utf8, False, err))
         Assert.Contains("w.txt", err)
         err = ""
-        Assert.False(FilesAndDir.WriteFile(d, "x", utf8, False, err))
+        Assert.False(FilesAndDir.WriteFile(dir, "x", utf8, False, err))
         Assert.NotEqual("", err)
         err = ""
-        Assert.False(FilesAndDir.WriteFile(d, "x", err))
+        Assert.False(FilesAndDir.WriteFile(dir, "x", err))
         Assert.NotEqual("", err)
     End Sub
 
@@ -152,7 +143,7 @@ Public Class FilesAndDirTests
         FilesAndDir.CopyFolders(0, New System.IO.DirectoryInfo(src).GetFileSystemInfos, P("cf") & "/")
         Assert.Equal("a", System.IO.File.ReadAllText(P("cf/a.txt")))
         Assert.Equal("b", System.IO.File.ReadAllText(P("cf/sub/b.txt")))
-        ' CopyDirRecurse's default filter ".*" skips a file without extension.
+        ' CopyDirRecurse's default filter ".*" skips a file without extension.".*" skips a file without extension.
         P("src/noext", "n")
         Assert.Equal("x" & System.IO.Path.DirectorySeparatorChar, FilesAndDir.AppendTerminalBackSlash("x" & New String(System.IO.Path.DirectorySeparatorChar, 2)))
         FilesAndDir.CopyDirRecurse(src, P("dr"))
@@ -224,8 +215,8 @@ Public Class FilesAndDirTests
             P(i & ".log", "x")
         Next
         P("6.txt", "x")
-        Assert.True(FilesAndDir.DeleteOldFiles(d, "*.log", 2))
-        Assert.Equal("4.log,5.log,6.txt", String.Join(",", System.IO.Directory.GetFiles(d).Select(Function(x) System.IO.Path.GetFileName(x)).OrderBy(Function(x) x)))
+        Assert.True(FilesAndDir.DeleteOldFiles(dir, "*.log", 2))
+        Assert.Equal("4.log,5.log,6.txt", String.Join(",", System.IO.Directory.GetFiles(dir).Select(Function(x) System.IO.Path.GetFileName(x)).OrderBy(Function(x) x)))
         Dim missing As String = P("none")
         Assert.False(FilesAndDir.DeleteOldFiles(missing, "*", 0))
         Assert.Contains("none", missing)
@@ -242,19 +233,19 @@ Public Class FilesAndDirTests
         P("sub/e.log", "e")
         P("sub/deep/f.txt", "f")
         Dim l As New ArrayList
-        Assert.True(FilesAndDir.GetFilesListRecursion(d, l, FilesAndDir.IsRecursion.TrueRecursion, "*.txt"))
+        Assert.True(FilesAndDir.GetFilesListRecursion(dir, l, FilesAndDir.IsRecursion.TrueRecursion, "*.txt"))
         Assert.Equal("a.txt,d.txt,f.txt", Names(l))
         l.Clear()
-        Assert.True(FilesAndDir.GetFilesListRecursion(d, l, FilesAndDir.IsRecursion.FalseRecursion))
+        Assert.True(FilesAndDir.GetFilesListRecursion(dir, l, FilesAndDir.IsRecursion.FalseRecursion))
         Assert.Equal("a.txt,b.log,c.dat", Names(l))
         l.Clear()
         Assert.True(FilesAndDir.GetFilesListRecursion(P("a.txt"), l))
         Assert.Equal({P("a.txt")}, l.ToArray)
         l.Clear()
-        Assert.True(FilesAndDir.GetFoldersListRecursion(d, l))
+        Assert.True(FilesAndDir.GetFoldersListRecursion(dir, l))
         Assert.Equal("deep,sub", Names(l))
         l.Clear()
-        Assert.True(FilesAndDir.GetFoldersListRecursion(d, l, FilesAndDir.IsRecursion.FalseRecursion))
+        Assert.True(FilesAndDir.GetFoldersListRecursion(dir, l, FilesAndDir.IsRecursion.FalseRecursion))
         Assert.Equal("sub", Names(l))
         Dim err As String = ""
         Assert.False(FilesAndDir.GetFoldersListRecursion(P("none"), l, , , err))
@@ -269,13 +260,13 @@ Public Class FilesAndDirTests
         P("sub/e.log", "e")
         P("sub/f.dat", "f")
         Dim l As New ArrayList
-        Assert.True(FilesAndDir.GetFilesListByFilter(d, l))
+        Assert.True(FilesAndDir.GetFilesListByFilter(dir, l))
         Assert.Equal("a.txt,b.log,d.txt,e.log,f.dat", Names(l))
         l.Clear()
-        Assert.True(FilesAndDir.GetFilesListByFilter(d, l, FilesAndDir.IsRecursion.TrueRecursion, ".txt .log", "", "sub", False))
+        Assert.True(FilesAndDir.GetFilesListByFilter(dir, l, FilesAndDir.IsRecursion.TrueRecursion, ".txt .log", "", "sub", False))
         Assert.Equal({"d.txt", "e.log"}, l.ToArray.Cast(Of String).OrderBy(Function(x) x))
         l.Clear()
-        Assert.True(FilesAndDir.GetFilesListByFilter(d, l, FilesAndDir.IsRecursion.FalseRecursion, ".log"))
+        Assert.True(FilesAndDir.GetFilesListByFilter(dir, l, FilesAndDir.IsRecursion.FalseRecursion, ".log"))
         Assert.Equal({P("b.log")}, l.ToArray)
     End Sub
 
@@ -307,7 +298,7 @@ Public Class FilesAndDirTests
     <Fact>
     Public Sub PathTextHelpers()
         Assert.Equal("/b", FilesAndDir.GetParentDirectoryName("/r/a/b/f.txt"))
-        ' The "/" lets Mono's GetDirectoryName cut off the file name; the "\" after the root are counted.
+        ' The "/" lets Mono's GetDirectoryName cut off the file name; the "\" after the root are counted."/" lets Mono's GetDirectoryName cut off the file name; the "\" after the root are counted.
         Assert.Equal("../../img/x.png", FilesAndDir.GetRelativePathFromCurrentFile("C:\site\a\b/page.htm", "C:\site\img\x.png", "C:\site"))
         Assert.Equal("img/x.png", FilesAndDir.GetRelativePathFromCurrentFile("", "C:\site\img\x.png", "C:\site"))
         Assert.Equal("D:\x.png", FilesAndDir.GetRelativePathFromCurrentFile("", "D:\x.png", "C:\site"))
@@ -345,9 +336,7 @@ Public Class FilesAndDirTests
 
     <Fact>
     Public Sub GetTemplatePathReadsTheRegistry()
-        Dim old As String = Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH")
         Dim key As String = "SOFTWARE\SysaLixTest" & Guid.NewGuid.ToString("N")
-        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", P("reg"))
         Try
             Using k As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(key)
                 k.SetValue("TemplatePath", "/templates")
@@ -355,7 +344,6 @@ Public Class FilesAndDirTests
             Assert.Equal("/templates", FilesAndDir.GetTemplatePath(key.Substring(9)))
         Finally
             Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(key, False)
-            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", old)
         End Try
     End Sub
 

@@ -3,16 +3,7 @@ Imports System.IO
 Imports SysaLix.Common.Draw
 
 Public Class ImagesTests
-    Implements IDisposable
-    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
-
-    Public Sub New()
-        Directory.CreateDirectory(dir)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(dir, True)
-    End Sub
+    Inherits TempFolderTest
 
     Private Shared Function Box(w As Integer, h As Integer) As PictureBox
         Dim bmp As New Bitmap(w, h)

@@ -2,22 +2,15 @@ Imports System.IO
 Imports Microsoft.Win32
 Imports SysaLix.Common.Shell
 
-' Mono keeps LocalMachine and ClassesRoot under MONO_REGISTRY_PATH, read once at the first registry
-' use in the process; later uses keep that store. Mono saves a changed key when a key opened with the
+' Mono keeps LocalMachine and ClassesRoot under MONO_REGISTRY_PATH (run-tests.sh points it at a temp
+' folder), read once at the first registry use in the process. Mono saves a changed key when a key opened with the
 ' same name text is closed, or at exit, so each test reads its keys back with the names the code
 ' used (closing them) before the keys are deleted; a changed key left unsaved in a deleted folder
 ' fails the process at exit.
 Public Class RegistryTests
     Implements IDisposable
-    Private ReadOnly store As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
-    Private ReadOnly savedPath As String = Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH")
     Private ReadOnly name As String = "sysalixtest" & Guid.NewGuid().ToString("N")
     Private ReadOnly reg As New RegistryHelper()
-
-    Public Sub New()
-        Directory.CreateDirectory(store)
-        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", store)
-    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each root As RegistryKey In {Registry.LocalMachine, Registry.ClassesRoot}
@@ -25,8 +18,6 @@ Public Class RegistryTests
                 root.DeleteSubKeyTree(key, False)
             Next
         Next
-        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", savedPath)
-        Directory.Delete(store, True)
     End Sub
 
     Private Shared Function Read(root As RegistryKey, key As String, Optional valueName As String = "") As Object

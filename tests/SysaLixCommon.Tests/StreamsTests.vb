@@ -2,19 +2,10 @@ Imports SysaLix.Common.IO
 Imports SysaLix.Common.Coding
 
 Public Class StreamsTests
-    Implements IDisposable
+    Inherits TempFolderTest
 
-    Private ReadOnly d As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid.ToString("N"))
-    Private ReadOnly f As String = System.IO.Path.Combine(d, "a.txt")
+    Private ReadOnly f As String = System.IO.Path.Combine(dir, "a.txt")
     Private ReadOnly s As New Streams
-
-    Public Sub New()
-        System.IO.Directory.CreateDirectory(d)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        System.IO.Directory.Delete(d, True)
-    End Sub
 
     ' L6, L7, L8
     <Fact>
@@ -40,7 +31,7 @@ Public Class StreamsTests
 
     <Fact>
     Public Sub MissingInputGivesNothingReturnsQuietlyOrThrows()
-        Dim missing As String = System.IO.Path.Combine(d, "none.txt")
+        Dim missing As String = System.IO.Path.Combine(dir, "none.txt")
         Assert.Null(s.FileToStrBuilder(missing, Encode.UTF8, CodePage.CYRILLIC_WINDOWS))
         Assert.Null(s.FileToStrBuilder(missing, System.Text.Encoding.UTF8))
         s.ReplaceInFile(missing, "a", "b", Encode.UTF8, CodePage.CYRILLIC_WINDOWS)

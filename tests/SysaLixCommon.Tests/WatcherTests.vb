@@ -1,20 +1,10 @@
 Imports SysaLix.Common.FileSystemWatcher
 
 Public Class WatcherTests
-    Implements IDisposable
-
-    Private ReadOnly d As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid.ToString("N"))
-
-    Public Sub New()
-        System.IO.Directory.CreateDirectory(d)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        System.IO.Directory.Delete(d, True)
-    End Sub
+    Inherits TempFolderTest
 
     Private Function P(ByVal name As String, Optional ByVal text As String = Nothing) As String
-        Dim f As String = System.IO.Path.Combine(d, name)
+        Dim f As String = System.IO.Path.Combine(dir, name)
         If text IsNot Nothing Then System.IO.File.WriteAllText(f, text)
         Return f
     End Function
@@ -25,7 +15,7 @@ Public Class WatcherTests
         Dim w As New Watcher
         Dim got As New System.Collections.Concurrent.BlockingCollection(Of String)
         AddHandler w.FolderFileChanged, Sub(m) got.Add(m)
-        Assert.True(w.StartWatcher(d, False, False, False, False, True, False, True, False, True))
+        Assert.True(w.StartWatcher(dir, False, False, False, False, True, False, True, False, True))
         Dim msg As String = ""
         Try
             P("new.txt", "x")
