@@ -103,7 +103,7 @@ Namespace XML
             If AutoSave Then Save()
         End Sub
 
-        Public Sub Save()
+        Private Sub Save()
             document.Save(fileName)
             changed = False
         End Sub
