@@ -154,10 +154,10 @@ Namespace IO
                                                ByVal fileInfo() As System.IO.FileSystemInfo, _
                                                ByVal destinationPath As String)
             Try
-                ' An entry with an empty Extension is treated as a folder and any other entry as a
-                ' file. destinationPath must already end with a directory separator because names
-                ' are appended directly.
-                If fileInfo(fileCount).Extension = "" Then
+                ' A DirectoryInfo entry is copied as a folder and any other entry as a file.
+                ' destinationPath must already end with a directory separator because names are
+                ' appended directly.
+                If TypeOf fileInfo(fileCount) Is System.IO.DirectoryInfo Then
                     Dim tmpDirectoryInfo As System.IO.DirectoryInfo = fileInfo(fileCount)
 
                     System.IO.Directory.CreateDirectory(destinationPath & tmpDirectoryInfo.Name)
@@ -359,6 +359,12 @@ Namespace IO
                     End If
                 Next
 
+                If isRecursive Then
+                    For Each subFolder As String In System.IO.Directory.GetDirectories(folderPath)
+                        KillTmpFiles(killMask, subFolder, True)
+                    Next
+                End If
+
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.KillTmpFiles (Удаляем все файлы в директории в имени которых встречается подстрока killMask)" & vbCrLf & _
                                            "данные в момент ошибки" & vbCrLf & _
@@ -403,12 +409,10 @@ Namespace IO
             Try
                 Dim text As String = FileToString(fileName, stEncoding)
                 If separator = vbCrLf Then
-                    ' Normalizes line breaks: CR becomes LF and LF pairs collapse. "a" CRLF "b"
-                    ' becomes "a" LF LF "b", then "a" LF "b", giving {"a","b"}. A blank line in
-                    ' CRLF text becomes four LFs, which collapse to two, so one empty element
-                    ' remains. A trailing break leaves a trailing empty element.
-                    text = text.Replace(Chr(13), Chr(10))
-                    text = text.Replace(Chr(10) + Chr(10), Chr(10))
+                    ' Normalizes line breaks: CRLF, then a lone CR, becomes LF, so CRLF, CR and LF
+                    ' text all split into their lines and a blank line stays an empty element. A
+                    ' trailing break leaves a trailing empty element.
+                    text = text.Replace(Chr(13) + Chr(10), Chr(10)).Replace(Chr(13), Chr(10))
                     separator = Chr(10)
                 End If
                 ' Only the first character of separator is used; ";;" splits on ";".
@@ -1387,9 +1391,9 @@ Namespace IO
             Dim j As Short
             Dim currentDirectory As String = ""
             Try
-                ' rootPath is given without a trailing backslash. Example: root "C:\site", file
-                ' "C:\site\a\b\page.htm", reference "C:\site\img\x.png". The folder part after the
-                ' root is "\a\b", the loop strips two backslashes so i is 2, and the result is
+                ' rootPath is given without a trailing directory separator. Example: root "/site",
+                ' file "/site/a/b/page.htm", reference "/site/img/x.png". The folder part after the
+                ' root is "/a/b", the loop strips two separators so i is 2, and the result is
                 ' "../../img/x.png". A reference that does not contain rootPath is returned
                 ' unchanged, backslashes included; the containment test is case-sensitive.
                 If fileReference.IndexOf(rootPath) = -1 Then Return fileReference
@@ -1399,14 +1403,14 @@ Namespace IO
                     currentDirectory = Mid(currentDirectory, Len(rootPath) + 1)
                 End If
                 For i = 0 To Len(currentDirectory)
-                    If InStr(currentDirectory, "\") <= 0 Then Exit For
-                    currentDirectory = Mid(currentDirectory, InStr(currentDirectory, "\") + 1)
+                    If InStr(currentDirectory, System.IO.Path.DirectorySeparatorChar) <= 0 Then Exit For
+                    currentDirectory = Mid(currentDirectory, InStr(currentDirectory, System.IO.Path.DirectorySeparatorChar) + 1)
                 Next
                 currentDirectory = ""
                 For j = 1 To i
                     currentDirectory &= "../"
                 Next
-                Return (currentDirectory & fileReference.Replace(rootPath & "\", "")).Replace("\", "/")
+                Return (currentDirectory & fileReference.Replace(rootPath & System.IO.Path.DirectorySeparatorChar, "")).Replace("\", "/")
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.GetRelativePathFromCurrentFile (Получить относительный путь файла(fileReference) от РУТА длятекущего файла (filename))" & vbCrLf & _
                                                             "данные в момент ошибки" & vbCrLf & _
@@ -1424,13 +1428,13 @@ Namespace IO
             If pathName Is Nothing OrElse pathName = "" Then Return ""
             Dim i As Short
             Dim j As Short
-            ' Example: "C:\a\b\c\" with up 2 gives "C:\a". Running out of backslashes returns "",
-            ' so "C:\a" with up 2 gives "". An up of 0 or less returns the path without trailing
-            ' backslashes.
-            pathName = pathName.TrimEnd(Chr(92))
+            ' Example: "/a/b/c/" with up 2 gives "/a". Running out of directory separators
+            ' returns "", so "/a" with up 2 gives "". An up of 0 or less returns the path without
+            ' trailing separators.
+            pathName = pathName.TrimEnd(System.IO.Path.DirectorySeparatorChar)
             Try
                 For i = 1 To up
-                    j = CShort(InStrRev(pathName, "\"))
+                    j = CShort(InStrRev(pathName, System.IO.Path.DirectorySeparatorChar))
                     If j = 0 Then Return ""
                     pathName = Mid(pathName, 1, j - 1)
                 Next

@@ -32,6 +32,7 @@ Public Class FilesAndDirTests
         Assert.Equal("a" & vbCrLf & "b" & vbCr & "c", FilesAndDir.FileToString(f, System.Text.Encoding.UTF8))
         Assert.Equal("a" & vbCrLf & "b" & vbCr & "c", FilesAndDir.FileToStringBuilder(f, System.Text.Encoding.UTF8).ToString)
         Assert.Equal({"a", "b", "c"}, FilesAndDir.FileToArray(f, vbCrLf, FilesAndDir.Codes.UTF8))
+        Assert.Equal({"one", "", "two", "three"}, FilesAndDir.FileToArray(P("lf.txt", "one" & vbLf & vbLf & "two" & vbLf & "three")))
         Assert.Equal({"x", "y"}, FilesAndDir.FileToArray(P("s.txt", "x;y"), ";;"))
         Dim nl As String = Environment.NewLine
         Using fs As New System.IO.FileStream(f, System.IO.FileMode.Open)
@@ -44,7 +45,7 @@ Public Class FilesAndDirTests
         Using r As New System.IO.StreamReader(f)
             Assert.Equal("a" & vbCrLf & "b" & vbCr & "c", FilesAndDir.StreamWinToString(r))
         End Using
-        ' A missing file gives "" here, Nothing from the builder and array forms."" here, Nothing from the builder and array forms.
+        ' A missing file gives "" here, Nothing from the builder and array forms.
         Assert.Equal("", FilesAndDir.FileToString(P("none.txt")))
         Assert.Null(FilesAndDir.FileToStringBuilder(P("none.txt"), System.Text.Encoding.UTF8))
         Assert.Null(FilesAndDir.FileToArray(P("none.txt")))
@@ -138,18 +139,19 @@ Public Class FilesAndDirTests
     Public Sub CopyJobsCopyFilesAndFolders()
         Dim src As String = P("src")
         P("src/a.txt", "a")
-        P("src/sub/b.txt", "b")
+        P("src/LICENSE", "n")
+        P("src/v1.2/z.txt", "z")
         System.IO.Directory.CreateDirectory(P("cf"))
         FilesAndDir.CopyFolders(0, New System.IO.DirectoryInfo(src).GetFileSystemInfos, P("cf") & "/")
         Assert.Equal("a", System.IO.File.ReadAllText(P("cf/a.txt")))
-        Assert.Equal("b", System.IO.File.ReadAllText(P("cf/sub/b.txt")))
-        ' CopyDirRecurse's default filter ".*" skips a file without extension.".*" skips a file without extension.
-        P("src/noext", "n")
+        Assert.Equal("n", System.IO.File.ReadAllText(P("cf/LICENSE")))
+        Assert.Equal("z", System.IO.File.ReadAllText(P("cf/v1.2/z.txt")))
+        ' CopyDirRecurse's default filter ".*" skips a file without extension.
         Assert.Equal("x" & System.IO.Path.DirectorySeparatorChar, FilesAndDir.AppendTerminalBackSlash("x" & New String(System.IO.Path.DirectorySeparatorChar, 2)))
         FilesAndDir.CopyDirRecurse(src, P("dr"))
         Assert.Equal("a", System.IO.File.ReadAllText(P("dr/a.txt")))
-        Assert.Equal("b", System.IO.File.ReadAllText(P("dr/sub/b.txt")))
-        Assert.False(System.IO.File.Exists(P("dr/noext")))
+        Assert.Equal("z", System.IO.File.ReadAllText(P("dr/v1.2/z.txt")))
+        Assert.False(System.IO.File.Exists(P("dr/LICENSE")))
         ' CopyFile replaces an existing target and leaves no .bak.
         Dim t As String = P("c/t.txt", "old")
         Assert.True(FilesAndDir.CopyFile(P("src/a.txt"), t))
@@ -205,8 +207,12 @@ Public Class FilesAndDirTests
         Dim k As String = P("x~tmp")
         P("x~tmp/a~tmp.txt", "a")
         P("x~tmp/b.txt", "b")
+        Dim inSub As String = P("x~tmp/sub/f~tmp.txt", "f")
         FilesAndDir.KillTmpFiles("~tmp", k)
         Assert.Equal({System.IO.Path.Combine(k, "b.txt")}, System.IO.Directory.GetFiles(k))
+        Assert.True(System.IO.File.Exists(inSub))
+        FilesAndDir.KillTmpFiles("~tmp", k, True)
+        Assert.False(System.IO.File.Exists(inSub))
     End Sub
 
     <Fact>
@@ -298,13 +304,14 @@ Public Class FilesAndDirTests
     <Fact>
     Public Sub PathTextHelpers()
         Assert.Equal("/b", FilesAndDir.GetParentDirectoryName("/r/a/b/f.txt"))
-        ' The "/" lets Mono's GetDirectoryName cut off the file name; the "\" after the root are counted."/" lets Mono's GetDirectoryName cut off the file name; the "\" after the root are counted.
-        Assert.Equal("../../img/x.png", FilesAndDir.GetRelativePathFromCurrentFile("C:\site\a\b/page.htm", "C:\site\img\x.png", "C:\site"))
-        Assert.Equal("img/x.png", FilesAndDir.GetRelativePathFromCurrentFile("", "C:\site\img\x.png", "C:\site"))
-        Assert.Equal("D:\x.png", FilesAndDir.GetRelativePathFromCurrentFile("", "D:\x.png", "C:\site"))
-        Assert.Equal("", FilesAndDir.GetRelativePathFromCurrentFile("", "C:\site\x.png", ""))
-        Assert.Equal("C:\a", FilesAndDir.BackToRoot("C:\a\b\c\", 2))
-        Assert.Equal("", FilesAndDir.BackToRoot("C:\a", 2))
+        Assert.Equal("../../img/x.png", FilesAndDir.GetRelativePathFromCurrentFile("/site/a/b/page.htm", "/site/img/x.png", "/site"))
+        Assert.Equal("img/x.png", FilesAndDir.GetRelativePathFromCurrentFile("/site/page.htm", "/site/img/x.png", "/site"))
+        Assert.Equal("img/x.png", FilesAndDir.GetRelativePathFromCurrentFile("", "/site/img/x.png", "/site"))
+        Assert.Equal("D:\x.png", FilesAndDir.GetRelativePathFromCurrentFile("", "D:\x.png", "/site"))
+        Assert.Equal("", FilesAndDir.GetRelativePathFromCurrentFile("", "/site/x.png", ""))
+        Assert.Equal("/a", FilesAndDir.BackToRoot("/a/b/c/", 2))
+        Assert.Equal("/srv/data", FilesAndDir.BackToRoot("/srv/data/logs", 1))
+        Assert.Equal("", FilesAndDir.BackToRoot("/a", 2))
         Assert.Equal("abc.txt", FilesAndDir.GetSafeFileName("a:b,c?.txt"))
         Assert.True(FilesAndDir.IsBadFileName("a,b.txt"))
         Assert.False(FilesAndDir.IsBadFileName("a|b.txt"))
