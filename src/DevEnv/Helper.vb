@@ -966,8 +966,6 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                         control = True
                     Case "pnl"
                         control = True
-                    Case "pb"
-                        control = True
                     Case "dtp"
                         control = True
                     Case Else
@@ -979,7 +977,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
             If control = False And line.Length >= 2 Then
                 returnValue = line.Substring(0, 2)
                 Select Case returnValue
-                    Case "lv", "lw", "tv", "tp", "TT"
+                    Case "lv", "lw", "tv", "tp", "TT", "pb"
                     Case Else
                         returnValue = ""
                 End Select
@@ -1027,9 +1025,9 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                 If controlText Is Nothing Then
                     ' The new declaration takes the place of the closing "End Module" or "End
                     ' Class" line and is followed by "End Class".
-                    outputText = r.Replace("End\s(Module|Class).*", "    Friend Shared " & controlName & " As String = 'графическая кнопка или контрол без свойства Text" & vbCrLf & "End Class", False, RegexExp.FindReplace.regexExpOptions.CMWC)
+                    outputText = r.Replace("\bEnd\s(Module|Class).*", "    Friend Shared " & controlName & " As String = 'графическая кнопка или контрол без свойства Text" & vbCrLf & "End Class", False, RegexExp.FindReplace.regexExpOptions.CMWC)
                 Else
-                    outputText = r.Replace("End\s(Module|Class).*", "    Friend Shared " & controlName & " As String = """ & controlText & """" & vbCrLf & "End Class", False, RegexExp.FindReplace.regexExpOptions.CMWC)
+                    outputText = r.Replace("\bEnd\s(Module|Class).*", "    Friend Shared " & controlName & " As String = """ & controlText & """" & vbCrLf & "End Class", False, RegexExp.FindReplace.regexExpOptions.CMWC)
                 End If
 
                 If outputText = "" Then

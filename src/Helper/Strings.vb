@@ -1112,7 +1112,7 @@ Public Class Strings
             rusString = Replace(rusString, "р", "r")
             rusString = Replace(rusString, "с", "s")
             rusString = Replace(rusString, "т", "t")
-            rusString = Replace(rusString, "у", "y")
+            rusString = Replace(rusString, "у", "u")
             rusString = Replace(rusString, "ф", "f")
             rusString = Replace(rusString, "х", "h")
             rusString = Replace(rusString, "ц", "tc")

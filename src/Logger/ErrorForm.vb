@@ -100,7 +100,8 @@ Public Class ErrorForm
     End Sub
 
    Private Sub ErrorForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
-      Const stackPattern As String = "<StackTrace/>Stack.*?>"
+      ' The whole trace, up to the end of its numbered block.
+      Const stackPattern As String = "<StackTrace/>Stack.*?(?=</\d+>)"
       Dim s As String
       Dim obfuscatedString As String
       Dim f As New RegexExp.FindReplace(ClipboardMsg)

@@ -130,6 +130,7 @@ Public Class DevEnvHelperTests
     <Fact>
     Public Sub ControlPrefixAndActionNames()
         Assert.Equal("lv", H.GetControlShortName("lvItems_DoubleClick"))
+        Assert.Equal("pb", H.GetControlShortName("pbLogo_Click"))
         Assert.Equal("[Таблица выбора", H.GetActionName("lv"))
         Assert.Equal("", H.GetControlShortName("Form1_Load"))
         Assert.Equal("", H.GetActionName("lbl"))
@@ -144,6 +145,8 @@ Public Class DevEnvHelperTests
         Assert.True(H.WriteToStrings(file, "\sbtnNo\s", "btnNo", "No"))
         Assert.True(H.WriteToStrings(file, "\spbLogo\s", "pbLogo", Nothing))
         Dim text As String = System.IO.File.ReadAllText(file)
+        ' "End Class" is found only as words of its own, not inside "Friend Class".
+        Assert.StartsWith("Friend Class Strings" & vbCrLf, text)
         Assert.Contains(Crlf("    Friend Shared btnOk As String = ""Done""", "    Friend Shared lblName As String = ""Name""",
                              "    Friend Shared btnNo As String = ""No""", "    Friend Shared pbLogo As String = '"), text)
         Assert.Contains(Crlf("'графическая кнопка или контрол без свойства Text", "End Class"), text)

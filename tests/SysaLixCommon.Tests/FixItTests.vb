@@ -11,9 +11,20 @@ Public Class FixItTests
         Assert.EndsWith("</1>", details)
     End Sub
 
+    <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+    Private Shared Sub Fail()
+        Throw New Exception("inner")
+    End Sub
+
+    ' "outer" thrown with a one-line stack around "inner", thrown with a two-line stack (Fail is
+    ' not inlined, so it keeps its own stack line under Mono).
     Private Shared Function Thrown() As Exception
         Try
-            Throw New Exception("outer", New Exception("inner"))
+            Try
+                Fail()
+            Catch ex As Exception
+                Throw New Exception("outer", ex)
+            End Try
         Catch ex As Exception
             Return ex
         End Try
@@ -49,9 +60,8 @@ Public Class FixItTests
     <Fact>
     Public Sub ObfuscationHidesTheStack()
         Dim texts() As String = Shown(FixIt.ErrorDetails(Thrown()), True)
-        Assert.Contains("outer", texts(0))
-        Assert.DoesNotContain("Thrown", texts(0))
-        Assert.DoesNotContain("Thrown", texts(1))
+        Assert.Equal("outer", texts(0).Trim)
+        Assert.DoesNotContain("at ", texts(1))
         Assert.Contains("inner", texts(1))
     End Sub
 

@@ -127,7 +127,7 @@ Public Class StringsTests
                 Assert.Equal("H" & vbLf & "Я", S.BytesToString1(New Byte() {72, 10, &HDF}))
                 Assert.Equal(ChrW(&HB0) & "z", S.Convert1251To8859("Аz"))
                 Assert.Equal("Аz", S.Convert1251To8859(ChrW(&HB0) & "z", False))
-                Assert.Equal("Kolbasa SHchai Nand", S.RusToLat("Колбаса Щчя\:#&"))
+                Assert.Equal("Kolbasa SHuchai Nand", S.RusToLat("Колбаса Щучя\:#&"))
                 Assert.Equal("a\b", S.RusToLat("а\б", True))
             End Sub)
     End Sub
