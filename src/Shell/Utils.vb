@@ -14,9 +14,9 @@ Namespace Shell
     Public Class Utils
         Private p As Process
         Public Function KillProcess() As Boolean
-            ' This does nothing unless StartAppAndWait has run on this same instance and
-            ' Process.Start returned a process.
-            If p IsNot Nothing Then
+            ' This does nothing unless StartAppAndWait has run on this same instance,
+            ' Process.Start returned a process and that process is still running.
+            If p IsNot Nothing AndAlso Not p.HasExited Then
                 p.Kill()
                 Return True
             End If
@@ -143,6 +143,9 @@ Namespace Shell
             psi.Arguments = arguments
             ' timeOut is in milliseconds, as WaitForExit expects.
             Dim newP As Process = Process.Start(psi)
+            ' Process.Start returns Nothing when the shell hands the file to an already running
+            ' application; there is then no process to wait for.
+            If newP Is Nothing Then Exit Sub
             newP.WaitForExit(timeOut)
             ' The process is still running after timeOut. A responsive process is asked to close
             ' its main window, and a hung one is killed. Neither branch waits afterwards, so the
@@ -372,9 +375,13 @@ Namespace Shell
                     ' opening any one of them fails, the whole search throws.
                     Console.WriteLine(p.MainWindowTitle + " - " + p.Handle.ToString)
                     If p.MainWindowTitle = mainWindowTitle Then
-                        ' This returns the native process handle, not a window handle.
+                        ' This returns the native process handle, not a window handle. The added
+                        ' reference keeps the dropped Process object from closing it, so the
+                        ' caller owns the handle.
+                        p.SafeHandle.DangerousAddRef(True)
                         Return p.Handle
                     End If
+                    p.Close()
                 Next
                 ' IntPtr.Zero means no process with that title was found.
                 Return 0

@@ -59,6 +59,7 @@ Public Class ShellUtilsTests
         Assert.True(shell.KillProcess())
         Assert.True(Running(0))
         Assert.True(shell.StartAppAndWait("/bin/sh", "-c ""exit 0""", Constants.WindowStyle.Normal))
+        Assert.False(shell.KillProcess())
     End Sub
 
     <Fact>
@@ -83,6 +84,14 @@ Public Class ShellUtilsTests
         Assert.False(started.HasExited)
         Utils.KillProcess(name, title, 100, True)
         Assert.True(Running(0))
+        ' Started through sh, so not this process's child: only FindProcess's handle reaches it, and
+        ' that handle must still read the process after a collection.
+        Process.Start("/bin/sh", "-c '" & sleeper & " 30 &'").WaitForExit()
+        Assert.True(Running(1))
+        Dim exitCode As Object() = {Utils.FindProcess(name, title), 0}
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+        Assert.True(CBool(GetType(Process).Assembly.GetType("Microsoft.Win32.NativeMethods").GetMethod("GetExitCodeProcess", {GetType(IntPtr), GetType(Integer).MakeByRefType()}).Invoke(Nothing, exitCode)))
     End Sub
 
     <Fact>
