@@ -44,7 +44,7 @@ Public Class RegistryHelper
     ''' the runtime type of Value.
     ''' </summary>
     Public Function WriteValue(ByVal ParentKey As RegistryKey, ByVal SubKey As String, ByVal ValueName As String, ByVal Value As Object) As Boolean
-        Dim CurrentKey As RegistryKey
+        Dim CurrentKey As RegistryKey = Nothing
         Try
             CurrentKey = ParentKey.OpenSubKey(SubKey, True)
 
@@ -56,6 +56,8 @@ Public Class RegistryHelper
             WriteValue = True
         Catch ex As Exception
             WriteValue = False
+        Finally
+            If CurrentKey IsNot Nothing Then CurrentKey.Close()
         End Try
     End Function
 
@@ -64,9 +66,9 @@ Public Class RegistryHelper
     ''' A missing value name still returns True, with Value set to Nothing.
     ''' </summary>
     Public Function ReadValue(ByVal ParentKey As RegistryKey, ByVal SubKey As String, ByVal ValueName As String, ByRef Value As Object) As Boolean
-        Dim CurrentKey As RegistryKey
+        Dim CurrentKey As RegistryKey = Nothing
         Try
-            CurrentKey = ParentKey.OpenSubKey(SubKey, True)
+            CurrentKey = ParentKey.OpenSubKey(SubKey)
             If CurrentKey Is Nothing Then
                 Throw New System.Exception("La Key del registro no existe")
             End If
@@ -74,11 +76,13 @@ Public Class RegistryHelper
             ReadValue = True
         Catch ex As Exception
             ReadValue = False
+        Finally
+            If CurrentKey IsNot Nothing Then CurrentKey.Close()
         End Try
     End Function
 
     Public Function DeleteValue(ByVal ParentKey As RegistryKey, ByVal SubKey As String, ByVal ValueName As String) As Boolean
-        Dim CurrentKey As RegistryKey
+        Dim CurrentKey As RegistryKey = Nothing
         Try
             CurrentKey = ParentKey.OpenSubKey(SubKey, True)
             If Not CurrentKey Is Nothing Then
@@ -91,6 +95,8 @@ Public Class RegistryHelper
             End If
         Catch ex As Exception
             DeleteValue = False
+        Finally
+            If CurrentKey IsNot Nothing Then CurrentKey.Close()
         End Try
     End Function
 
@@ -109,7 +115,7 @@ Public Class RegistryHelper
         Try
             ' CreateSubKey opens an existing key instead of failing, so repeated calls return
             ' True.
-            ParentKey.CreateSubKey(SubKey)
+            ParentKey.CreateSubKey(SubKey).Close()
             CreateSubKey = True
         Catch ex As Exception
             CreateSubKey = False
@@ -120,7 +126,7 @@ Public Class RegistryHelper
     ''' strSubKeys is left untouched whenever the result is False.
     ''' </summary>
     Public Function GetAllSubKeys(ByVal ParentKey As RegistryKey, ByVal SubKey As String, ByRef strSubKeys() As String) As Boolean
-        Dim CurrentKey As RegistryKey
+        Dim CurrentKey As RegistryKey = Nothing
         Try
             CurrentKey = ParentKey.OpenSubKey(SubKey)
             If Not CurrentKey Is Nothing Then
@@ -131,6 +137,8 @@ Public Class RegistryHelper
             End If
         Catch ex As Exception
             GetAllSubKeys = False
+        Finally
+            If CurrentKey IsNot Nothing Then CurrentKey.Close()
         End Try
     End Function
 End Class
