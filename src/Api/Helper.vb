@@ -17,7 +17,7 @@ Public Class Helper
     ' этой проблемы применяется функция ниже, которая создает выходную клон-строку
     ' с ANSI-добными именами файлов, читаемых Всеми доступными оси средствами
     Private Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As String, _
-        ByVal lpszShortPath As String, ByVal cchBuffer As Long) As Integer
+        ByVal lpszShortPath As String, ByVal cchBuffer As Integer) As Integer
 
     ''' <summary>
     ''' Returns the handle of the window with keyboard focus on the calling thread's message queue.
@@ -27,7 +27,7 @@ Public Class Helper
     End Function
 
     <DllImport("User32.DLL", EntryPoint:="SetFocus")>
-    Public Shared Function SetFocus(ByVal hwnd As Long) As IntPtr
+    Public Shared Function SetFocus(ByVal hwnd As IntPtr) As IntPtr
     End Function
 
 
@@ -125,11 +125,11 @@ Public Class Helper
     End Enum
 
     ''' <summary>
-    ''' The path is passed as an address from StrPtr. The ByRef Byte passes the address of the first
-    ''' element of the descriptor array.
+    ''' The path is passed as a Unicode string, pinned by the marshaler for the call only. The ByRef
+    ''' Byte passes the address of the first element of the descriptor array.
     ''' </summary>
-    Public Declare Function SetFileSecurityW Lib "advapi32.dll" (ByVal lpFileName As Integer, ByVal SecurityInformation As Integer, ByRef pSecurityDescriptor As Byte) As Integer
-    Public Declare Function GetFileSecurityW Lib "advapi32.dll" (ByVal lpFileName As Integer, ByVal RequestedInformation As Integer, ByRef pSecurityDescriptor As Byte, ByVal nLength As Integer, ByRef lpnLengthNeeded As Integer) As Integer
+    Public Declare Unicode Function SetFileSecurityW Lib "advapi32.dll" (ByVal lpFileName As String, ByVal SecurityInformation As Integer, ByRef pSecurityDescriptor As Byte) As Integer
+    Public Declare Unicode Function GetFileSecurityW Lib "advapi32.dll" (ByVal lpFileName As String, ByVal RequestedInformation As Integer, ByRef pSecurityDescriptor As Byte, ByVal nLength As Integer, ByRef lpnLengthNeeded As Integer) As Integer
     Private Declare Function GetVersion Lib "kernel32" () As Integer
     '
     Private Const ERROR_PRIVILEGE_NOT_HELD As Integer = 1314
@@ -183,7 +183,7 @@ Public Class Helper
 
             ' The first call passes length 0 only to learn the size. The code continues only if
             ' the call fails with ERROR_INSUFFICIENT_BUFFER.
-            If GetFileSecurityW(StrPtr(sourceFile), CInt(SecInfo), 0, 0, nLengthNeeded) = 0 And
+            If GetFileSecurityW(sourceFile, CInt(SecInfo), 0, 0, nLengthNeeded) = 0 And
             Err.LastDllError = ERROR_INSUFFICIENT_BUFFER Then
 
                 ' Sized exactly to the reported length. For example, 120 gives indices 0 to 119.
@@ -191,7 +191,7 @@ Public Class Helper
 
                 Try
                     ' There are security attributes, so get them
-                    If GetFileSecurityW(StrPtr(sourceFile), CInt(SecInfo), mSecurity(0),
+                    If GetFileSecurityW(sourceFile, CInt(SecInfo), mSecurity(0),
                                         nLengthNeeded, nLengthNeeded) = 0 Then
 
                         Throw New System.ComponentModel.Win32Exception(Marshal.GetLastWin32Error())
@@ -203,7 +203,7 @@ Public Class Helper
                     Throw New Exception()
 
                 End Try
-                Return SetFileSecurityW(StrPtr(destFile), CInt(SecInfo), mSecurity(0)) <> 0
+                Return SetFileSecurityW(destFile, CInt(SecInfo), mSecurity(0)) <> 0
 
             End If
 
@@ -226,16 +226,16 @@ Public Class Helper
     ''' </summary>
     ''' <param name="obj">Объект, для которго требуется найти указатель</param>
     ''' <returns>Указатель</returns>
-    Public Function StrPtr(ByVal obj As Object) As Integer
+    Public Function StrPtr(ByVal obj As Object) As IntPtr
 
         ' Проверка начальных данных 
         If obj Is Nothing Then Return 0
 
-        Dim ptr As Integer
+        Dim ptr As IntPtr
         Try
-            ' Pinning keeps obj from moving so the address stays valid. In a 64-bit process, an
-            ' address outside Integer range makes ToInt32 throw, which lands in the Catch below.
-            ptr = Runtime.InteropServices.GCHandle.Alloc(obj, Runtime.InteropServices.GCHandleType.Pinned).AddrOfPinnedObject.ToInt32()
+            ' Pinning keeps obj from moving so the address stays valid for the caller. The address
+            ' is kept whole as an IntPtr, so it also holds in a 64-bit process.
+            ptr = Runtime.InteropServices.GCHandle.Alloc(obj, Runtime.InteropServices.GCHandleType.Pinned).AddrOfPinnedObject
 
         Catch ex As Exception
             ' The method name is read by reflection so the message names StrPtr without a literal.
