@@ -126,22 +126,24 @@ Public Class EnumWnd
     ''' <remarks>Работает со всеми окнами, вторго уровня и не только</remarks>
     Public Function FindWindow(ByVal title As String) As IntPtr
 
-        ' Add the WndH Sub to the WndH event.
+        ' Add the WndH Sub to the WndH event, for this search only. A handle from an earlier
+        ' search is cleared first.
         AddHandler WndH, AddressOf FindWnds
+        HwndWindow = IntPtr.Zero
 
         ' caption stays set after this call and also affects later GetWindows calls.
         caption = title
 
-        ' Get all Windows.
+        ' Get all Windows. EnumWindows returns only after the last callback.
         GetWindows()
+        RemoveHandler WndH, AddressOf FindWnds
 
         ' Check if the Window was found.
         For i = 0 To 255
             ' Polls up to 256 times at 10 ms each, about 2.56 seconds in all.
             System.Threading.Thread.Sleep(10)
 
-            ' The IntPtr.ToString of a zero handle is "0". A handle left from an earlier call is
-            ' returned at once.
+            ' The IntPtr.ToString of a zero handle is "0".
             If HwndWindow.ToString <> "0" Then Return HwndWindow
 
         Next
