@@ -410,8 +410,9 @@ Namespace RegexExp
                     bError = False
                     Return m_TextToParse
                 Catch exp As Exception
-                    ' Failures are not thrown here. The error text is returned as if it were the
-                    ' result, and bError is left as passed.
+                    ' Failures are not thrown here. bError is set and the error text is returned
+                    ' in place of the result.
+                    bError = True
                     Return "Ошибка в Function ReplaceMatchItSelf" & vbNewLine & _
                         "Данные в момент возникновения ошибки" & vbNewLine & _
                         "regexExp(Образец - регулярное выражение) = " & regexExp.ToString & vbNewLine & _
@@ -749,6 +750,8 @@ Namespace RegexExp
             Try
                 Dim ArList As New ArrayList
                 ArList = GetMatchArrayList(regexString, isError, regexOption)
+                ' On a bad pattern the list holds the error message, not a match.
+                If isError Then Return Nothing
                 If ArList Is Nothing Or ArList.Count = 0 Then
                     ' function returns an empty string if expression is false
                     Return ""
@@ -784,8 +787,10 @@ Namespace RegexExp
             Dim ArList As New ArrayList
 
             Try
-                ' The literal False passed for bError discards the error flag.
-                ArList = GetMatchArrayList(regex, False, regexOption)
+                ' On a bad pattern the list holds the error message; it is thrown, not returned.
+                Dim bError As Boolean
+                ArList = GetMatchArrayList(regex, bError, regexOption)
+                If bError Then Throw New ArgumentException(ArList(0))
 
                 If ArList Is Nothing Or ArList.Count = 0 Then
                     Return ""

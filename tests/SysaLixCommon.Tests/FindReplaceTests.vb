@@ -48,6 +48,9 @@ Public Class FindReplaceTests
         Dim failed As Boolean
         Assert.Equal(1, fr.GetMatchArrayList("(", failed).Count)
         Assert.True(failed)
+        ' A bad pattern is a failure, not a match.
+        Assert.Null(fr.GetOneMatch("("))
+        Assert.ThrowsAny(Of Exception)(Function() fr.GetOneMatchByNumber("(", FindReplace.numberMatch.First))
     End Sub
 
     <Fact>
@@ -70,6 +73,7 @@ Public Class FindReplaceTests
         Assert.Equal(2S, fr.GetMatchFromArrayLine(lines, "\d", 0, 4, True, "T_PIC"))
         Assert.Equal(3S, fr.GetMatchFromArrayLine(lines, "\d", 0, 4, False))
         Assert.Equal(-1S, fr.GetMatchFromArrayLine(lines, "\d", 4, 4, True))
+        Assert.Equal(-1S, fr.GetMatchFromArrayLine(lines, "(", 0, 4, True))
         Assert.ThrowsAny(Of Exception)(Function() fr.GetMatchFromArrayLine(lines, "z", 0, 9, True))
     End Sub
 
@@ -184,7 +188,9 @@ Public Class FindReplaceTests
         Dim fr As New FindReplace("a1 b22 c1")
         Assert.Equal("a[1] b[22] c[1]", fr.ReplaceMatchItSelf("\d+", "[></\str/\regex/\><]"))
         Assert.Equal("a[1] b[22] c[1]", fr.TextToParse)
-        Assert.StartsWith("Ошибка в Function ReplaceMatchItSelf", fr.ReplaceMatchItSelf("(", "x"))
+        Dim failed As Boolean
+        Assert.StartsWith("Ошибка в Function ReplaceMatchItSelf", fr.ReplaceMatchItSelf("(", "x", failed))
+        Assert.True(failed)
     End Sub
 
     <Fact>
