@@ -290,10 +290,10 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
         ''' <returns>Возвращает строку переменных через запятую</returns>
         Public Shared Function GetVariables(ByRef input As String, Optional ByRef variables As ArrayList = Nothing) As String
 
-            ' With no "(" in input, IndexOf gives -1 and Substring throws here, before the Try.
-            ' The caller then gets the plain ArgumentOutOfRangeException rather than the wrapped
-            ' message.
+            ' With no "(" in input, such as a field, enum or class line, there are no parameters:
+            ' input is cleared and "" returned, as for an empty list below.
             Dim findBegin As Integer = input.IndexOf("(") 'Обрезаем ,только переменные
+            If findBegin < 0 Then input = "" : Return ""
             input = input.Substring(findBegin)
 
             Dim r As New RegexExp.FindReplace(input)
@@ -325,11 +325,11 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                         If CType(sp(s), String).IndexOf(Environment.NewLine) <> -1 Then
                             ''Nothing
                         Else
-                            sp(s) = sp(s).Trim(" "c).Trim("(").Replace("ByVal ", "").Replace("ByRef ", "").Trim(")")
-                            ' After ByVal and ByRef are removed, the text must read "name As
-                            ' Type"; "(ByVal a As Integer," becomes "a As Integer". Fewer than
-                            ' three space-separated parts make output(2) throw, and the error is
-                            ' wrapped below.
+                            sp(s) = Regex.Replace(sp(s).Trim(" "c).Trim("("), "\b(Optional|ParamArray)\s", "").Replace("ByVal ", "").Replace("ByRef ", "").Trim(")")
+                            ' After Optional, ParamArray, ByVal and ByRef are removed, the text must
+                            ' read "name As Type"; "(ByVal a As Integer," becomes "a As Integer".
+                            ' Fewer than three space-separated parts make output(2) throw, and the
+                            ' error is wrapped below.
                             output = CType(sp(s), String).Split(" "c)
                             sp(s) = output(0) & " " & output(1) & " " & output(2).Trim(","c)
                             outputTrim = outputTrim & "'Dim " & sp(s) & " = Nothing" & ControlChars.CrLf

@@ -57,7 +57,7 @@ Public Class DevEnvHelperTests
     End Sub
 
     <Fact>
-    Public Sub GetVariablesNamesParametersAndFailsWithoutParenthesis()
+    Public Sub GetVariablesNamesParametersAndNoneWithoutParenthesis()
         Dim text As String = AddHeader
         Dim names As ArrayList = Nothing
         Assert.Equal("a, b", H.GetVariables(text, names))
@@ -66,7 +66,9 @@ Public Class DevEnvHelperTests
         text = "Public Sub Run() "
         Assert.Equal("", H.GetVariables(text, names))
         Assert.Equal("", text)
-        Assert.Throws(Of ArgumentOutOfRangeException)(Sub() H.GetVariables("Dim x As Integer"))
+        text = "Dim x As Integer"
+        Assert.Equal("", H.GetVariables(text, names))
+        Assert.Equal("", text)
     End Sub
 
     <Fact>
@@ -122,6 +124,7 @@ Public Class DevEnvHelperTests
         Assert.Equal("btn", info.ShortName)
         Assert.Equal("[Кнопка", info.ActionName)
         Assert.StartsWith("#Region  "" btnOk_Click (_)""", info.ProcedureComment)
+        Assert.Equal(H.CommentSummaryEnum, H.GetAllProcedureInfo("    Public Enum Colors", file, project).ProcedureComment)
         Dim names As ArrayList = Nothing
         H.GetVariablesFromComments(Crlf("''' <param name='sender'> s </param>", "''' <param name=""q""> q </param>", "''' <param name='x'> v </param>"), names)
         Assert.Equal({"x"}, names.ToArray())
