@@ -1021,17 +1021,20 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
             ' An empty result means the control has no declaration yet, so one is added at the end
             ' of the file.
             Dim findValue As String = r.GetOneMatch(regex, False, RegexExp.FindReplace.regexExpOptions.CMWC)
+            ' The members of a Module are shared already and cannot be declared Shared.
+            Dim member As String = If(r.GetOneMatch("^\s*End\sModule\b", False, RegexExp.FindReplace.regexExpOptions.CMWC) = "", "    Friend Shared ", "    Friend ")
             If findValue = "" Then 'не нашел значит добавляю в конец
                 If controlText Is Nothing Then
                     ' The new declaration takes the place of the closing "End Module" or "End
-                    ' Class" line and is followed by "End Class".
-                    outputText = r.Replace("\bEnd\s(Module|Class).*", "    Friend Shared " & controlName & " As String = 'графическая кнопка или контрол без свойства Text" & vbCrLf & "End Class", False, RegexExp.FindReplace.regexExpOptions.CMWC)
+                    ' Class" line and is followed by the same closing line.
+                    outputText = r.Replace("\bEnd\s(Module|Class).*", member & controlName & " As String = 'графическая кнопка или контрол без свойства Text" & vbCrLf & "End $1", False, RegexExp.FindReplace.regexExpOptions.CMWC)
                 Else
-                    outputText = r.Replace("\bEnd\s(Module|Class).*", "    Friend Shared " & controlName & " As String = """ & controlText & """" & vbCrLf & "End Class", False, RegexExp.FindReplace.regexExpOptions.CMWC)
+                    outputText = r.Replace("\bEnd\s(Module|Class).*", member & controlName & " As String = """ & controlText & """" & vbCrLf & "End $1", False, RegexExp.FindReplace.regexExpOptions.CMWC)
                 End If
 
                 If outputText = "" Then
                     MsgBox("Ошибка при замене End\sModule.* на     Friend Shared " & controlName & " As String = """ & controlText & """" & vbCrLf & "End Class", MsgBoxStyle.Critical)
+                    Return False 'the file is left as it was
                 End If
                 common.IO.FilesAndDir.WriteFile(fileName, outputText, "") 'Самая последняя строка End Module меняю как нужно мне.
             Else
@@ -1039,7 +1042,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                 Else
                     ' When controlText is Nothing, outputText stays "", so the length check below
                     ' throws and the file is not written.
-                    outputText = r.Replace(regex, "    Friend Shared " & controlName & " As String = """ & controlText & """" & vbCrLf, False, RegexExp.FindReplace.regexExpOptions.CMWC)
+                    outputText = r.Replace(regex, member & controlName & " As String = """ & controlText & """" & vbCrLf, False, RegexExp.FindReplace.regexExpOptions.CMWC)
                 End If
                 If outputText Is Nothing Then Return False
                 ' A replaced text under 120 characters counts as a failed replacement, and the
@@ -1050,8 +1053,8 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                 common.IO.FilesAndDir.WriteFile(fileName, outputText, "") 'Самая последняя строка End Module меняю как нужно мне.
             End If
             r = Nothing
-            ' True is returned whenever execution gets this far; False is returned only when the
-            ' replacement result is Nothing.
+            ' True is returned whenever execution gets this far; False is returned when the file
+            ' has no closing line to add before, or the replacement result is Nothing.
             Return True
         End Function
 

@@ -154,6 +154,21 @@ Public Class DevEnvHelperTests
                              "    Friend Shared btnNo As String = ""No""", "    Friend Shared pbLogo As String = '"), text)
         Assert.Contains(Crlf("'графическая кнопка или контрол без свойства Text", "End Class"), text)
         Assert.Throws(Of Exception)(Function() H.WriteToStrings(file, "\sbtnOk\s", "btnOk", Nothing))
+
+        ' A Module keeps its End Module line and gets no Shared members.
+        Dim moduleFile As String = WriteTemp("ModuleStrings.vb", Crlf("Module Strings", "    ' Texts shown on the controls of the main form, one line each",
+            "    Friend btnOk As String = ""OK""", "End Module"))
+        Assert.True(H.WriteToStrings(moduleFile, "\sbtnNo\s", "btnNo", "No"))
+        Assert.True(H.WriteToStrings(moduleFile, "^.*\sbtnOk\s.*\n", "btnOk", "Done"))
+        Assert.Contains(Crlf("    Friend btnOk As String = ""Done""", "    Friend btnNo As String = ""No""", "End Module"), System.IO.File.ReadAllText(moduleFile))
+
+        ' Without a closing line, the error box (closed here by a timer) is shown and nothing is written.
+        Dim noEnd As String = WriteTemp("NoEnd.vb", "Friend Class Strings")
+        Using closer As New Timer With {.Interval = 300, .Enabled = True}
+            AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form).ToList().ForEach(Sub(f) f.Close())
+            Assert.False(H.WriteToStrings(noEnd, "\sbtnNo\s", "btnNo", "No"))
+        End Using
+        Assert.Equal("Friend Class Strings", System.IO.File.ReadAllText(noEnd))
     End Sub
 
     <Fact>
