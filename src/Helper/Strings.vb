@@ -805,15 +805,17 @@ Public Class Strings
 
     ''' text(Строка, в которой происходит поиск)  subString(Подстрока, которая вхождения которой ищется в text)
     Public Shared Function CountSubstringInString(text As String, subString As String) As Integer
-        ' Nothing arguments, or a text no longer than subString, leave the function with the
+        ' Nothing arguments, or a text shorter than subString, leave the function with the
         ' default 0.
-        If text Is Nothing OrElse subString Is Nothing OrElse text.Length <= subString.Length Then Exit Function
+        If text Is Nothing OrElse subString Is Nothing OrElse text.Length < subString.Length Then Exit Function
         If subString = "" Then Return 0
         Dim arr() As String = {""} 'Массив в котором надо проверить наличие подстроки
         Try
             ' The result is the upper bound of the pieces Split collects. For example, "a;b;c"
-            ' with ";" gives 2.
+            ' with ";" gives 2. Split drops an empty last piece, so when the pieces joined again
+            ' fall short of text, it ended with subString and that piece is counted back.
             Split(text, subString, arr, -1)
+            If String.Join(subString, arr) <> text Then Return arr.GetUpperBound(0) + 1
             Return arr.GetUpperBound(0)
         Catch ex As Exception
             Throw New Exception("Ошибка в CountstringInString (Подсчет количества вхождений подстроки в строке)" & vbNewLine & _

@@ -24,6 +24,8 @@ Public Class StringsTests
         Assert.Null(S.StringToArray(""))
         Assert.Equal("a,b,", S.ArrayToString(New String() {"a", "b"}, ","))
         Assert.Equal(2, S.CountSubstringInString("a;b;c", ";"))
+        Assert.Equal(2, S.CountSubstringInString("a;b;", ";"))
+        Assert.Equal(1, S.CountSubstringInString("ab", "ab"))
         Assert.Equal(New String() {"a", "b"}, S.RemoveEmptyLinesFromArray(New String() {"b", "", Nothing, "a"}, True))
         Assert.Equal(New String() {"a", "b", "c"}, S.AddArray(New String() {"a"}, New String() {"b", "c"}))
         Assert.Equal(New String() {"x", "1"}, S.ArrayListToArray(New ArrayList From {"x", 1}))
