@@ -160,7 +160,7 @@ Namespace Coding
                 ' exception type is not kept.
                 Throw New Exception("Ошибка в FormX.Covert (Преобразовать строку с исходной кодировкой в строку с требуемой кодировкой)" & vbCrLf & _
                                     "данные в момент ошибки" & vbCrLf & _
-                                    "input( Входная строка ) = " & input.ToString() & vbCrLf & _
+                                    "input( Входная строка ) = " & input & vbCrLf & _
                                     "srcCodePage( Исходнвя кодовая страница ) = " & srcCodePage.ToString() & vbCrLf & _
                                     "tgtCodePage( В какую кодовую страницу надо преобразовать ) = " & tgtCodePage.ToString() & vbCrLf & _
                                     vbCrLf & vbCrLf & _
@@ -185,8 +185,8 @@ Namespace Coding
             Catch ex As Exception
                 Throw New Exception("Ошибка в Converter.FileEncodeDecode (Исходный файл конвертируем в выходной с заданными параметрами перекодирования)" & vbCrLf & _
                                     "данные в момент ошибки" & vbCrLf & _
-                                    "sourceFile( Полный путь исходного файла ) = " & sourceFile.ToString() & vbCrLf & _
-                                    "destFile( Полный путь конвертированного файла ) = " & destFile.ToString() & vbCrLf & _
+                                    "sourceFile( Полный путь исходного файла ) = " & sourceFile & vbCrLf & _
+                                    "destFile( Полный путь конвертированного файла ) = " & destFile & vbCrLf & _
                                     "sourceEncode( Кодировка исходного файла ) = " & sourceEncode.ToString() & vbCrLf & _
                                     "sourceCodePage( Кодовая страница исходного файла ) = " & sourceCodePage.ToString() & vbCrLf & _
                                     "destEncode( Кодировка для конвертированного файла ) = " & destEncode.ToString() & vbCrLf & _
