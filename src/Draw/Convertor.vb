@@ -23,8 +23,8 @@ Namespace Draw
       Next x
 
       If resizeHeight > 0 AndAlso resizeWidth > 0 Then
-        ' Keeps the source pixel format. Graphics.FromImage throws for indexed formats.
-        Dim bmp As New Bitmap(resizeWidth, resizeHeight, source.PixelFormat)
+        ' 32-bit ARGB whatever the source's format: Graphics.FromImage throws for indexed ones (GIF).
+        Dim bmp As New Bitmap(resizeWidth, resizeHeight)
         Dim g As Graphics = Graphics.FromImage(bmp)
         g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         ' Example: 800x600 to 400x300 scales by 0.5 both ways, so drawing the full source
@@ -34,6 +34,7 @@ Namespace Draw
         g.DrawImage(source, rect, rect, GraphicsUnit.Pixel)
         g.Dispose()
         bmp.Save(memoryStream, eci, ep)
+        bmp.Dispose()
       Else
         source.Save(memoryStream, eci, ep)
       End If
@@ -47,6 +48,7 @@ Namespace Draw
     Public Shared Function ConvertImage(ByVal source As Image, ByVal quality As Integer, ByVal resizeWidth As Integer, _
                                         ByVal resizeHeight As Integer) As Image
       Dim output As MemoryStream = ConvertImageToStream(source, quality, resizeWidth, resizeHeight)
+      output.Position = 0
       Dim result As Image = Image.FromStream(output)
       output.Close()
       Return result

@@ -9,6 +9,10 @@ Public Class DrawConversionTests
             Assert.Equal(ImageFormat.Jpeg.Guid, result.RawFormat.Guid)
             Assert.Equal(New Size(4, 3), result.Size)
         End Using
+        ' An indexed source, as a GIF decodes to.
+        Using gif As New Bitmap(8, 6, PixelFormat.Format8bppIndexed), result As Image = Convertor.ConvertImage(gif, 80, 4, 3)
+            Assert.Equal(New Size(4, 3), result.Size)
+        End Using
     End Sub
 
     ' Without both sizes the image keeps its size; the stream is left at its end.
