@@ -137,7 +137,7 @@ Namespace XML
         ''' <param name="text">Строка</param>
         ''' <returns>Объект</returns>
         Public Shared Function CustomString(ByVal text As String, ByVal formatter As IFormatter) As Object
-            Dim buffer() As Byte = System.Text.Encoding.Default.GetBytes(text)
+            Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(text)
             Return CustomArray(buffer, formatter)
         End Function
 

@@ -42,7 +42,7 @@ Public Class DeserializeTests
     Public Sub SoapBinaryAndACustomFormatterReadArraysFilesAndText()
         Dim soap As Byte() = Serialized(New SoapFormatter())
         AssertSample(Deserialize.SoapArray(soap))
-        AssertSample(Deserialize.SoapString(Encoding.Default.GetString(soap)))
+        AssertSample(Deserialize.SoapString(Encoding.UTF8.GetString(soap)))
         Dim file As String = Path.Combine(dir, "s.soap")
         System.IO.File.WriteAllBytes(file, soap)
         AssertSample(Deserialize.SoapFile(file))
