@@ -90,7 +90,7 @@ Namespace Global.SysaLix
                         "details :" & vbCrLf & _
                         "sqlQuery = " & sqlQuery.ToString & vbCrLf & "сonnectionString = " & connectionString.ToString & vbCrLf & vbCrLf & vbCrLf & FixIt.ErrorDetails(ex)
             Finally
-
+                connectionString.Close()
             End Try
         End Function
 

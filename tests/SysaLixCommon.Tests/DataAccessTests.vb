@@ -46,9 +46,12 @@ Public Class DataAccessTests
                      Assert.StartsWith("Error in  CreateMyDataSet", errorString)
                      Assert.Contains("no such table: " & table, errorString)
                      Assert.False(completed)
-                     Dim commandError As String = data.CreateMySqlCommand("SELEC 1", New SqlConnection(connection))
+                     Dim same As New SqlConnection(connection)
+                     Dim commandError As String = data.CreateMySqlCommand("SELEC 1", same)
                      Assert.StartsWith("Error in CreateMySqlCommand", commandError)
                      Assert.Contains("near ""SELEC"": syntax error", commandError)
+                     ' The failed command closed the connection, so it opens again.
+                     Assert.Equal("", data.CreateMySqlCommand("SELECT 1", same))
                  End Sub)
     End Sub
 End Class
