@@ -24,8 +24,8 @@ Public Class Picture
             ' Create the target folder first so saving to a new path does not fail.
             FilesAndDir.CreateDir(System.IO.Path.GetDirectoryName(fileName), "")
             Images.ImageSaveAs(picImage, fileName, "Jpeg", 100, False, "50", "50")
-            Me.Dispose()
-            Me.Close()
+            ' Closed once Show or ShowDialog is done with the form, not while it is being shown.
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
         Catch ex As Exception
             ' Message includes the path so a failed capture can be traced.
             Throw New Exception("Неправильные данные  - " & vbCrLf & "fileName - " & fileName & vbCrLf & ErrorDetails(ex))

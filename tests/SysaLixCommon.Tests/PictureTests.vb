@@ -27,6 +27,10 @@ Public Class PictureTests
             Assert.True(idle.Visible)
             Assert.Equal(1, Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Length)
             idle.Close()
+
+            Dim modal As New Picture With {.fileName = Path.Combine(dir, "modal.jpg")}
+            Assert.Equal(DialogResult.Cancel, modal.ShowDialog())
+            Assert.True(System.IO.File.Exists(modal.fileName))
         Finally
             coloured.Close()
             If Directory.Exists(dir) Then Directory.Delete(dir, True)
