@@ -362,6 +362,8 @@ Namespace XML
                 Me.AppConfigItem = New AppSetting(Me.txtSettingKey.Text, Me.txtSettingValue.Text, "", "")
                 ''Обновляем item
                 Me.AppConfigSettings.Update(AppConfigItem)
+                ''расширение поиска комментария
+                Me.DefineCommentsExpression()
                 ''Обновляем comment item'a
                 Me.UpdateItemComments(Me.txtSettingKey.Text, Me.txtSettingComment.Text)
                 ' LoadCfg recreates the settings object after the comment write and clears the
@@ -412,7 +414,8 @@ Namespace XML
             FindReplace = New FindReplace(Me.appConfigFile)
             Replaced = False
             ''------------------- Находим комментарий с нужными нам словами --------------------------------|
-            Result = FindReplace.Replace(Me.expression, "<!-- """ + key + """ " + comments + " -->", Replaced, RegexExp.FindReplace.regexExpOptions.CMWC)
+            ' $ is doubled in replacements, so a $ in the key, comment or value stays as typed.
+            Result = FindReplace.Replace(Me.expression, ("<!-- """ + key + """ " + comments + " -->").Replace("$", "$$"), Replaced, RegexExp.FindReplace.regexExpOptions.CMWC)
             If Result.Length > 0 And Replaced = False Then
                 ''--------------------------------------- Перезаписываем config  --------------------------------|
                 FilesAndDir.WriteFile(Me.appConfigFile, Result, "")
@@ -420,7 +423,8 @@ Namespace XML
                 Return True
             End If
             ''---------------------------- Заменяет пробелы словом "\s" в key для поиска в строке --------------------------|
-            key = key.Replace(" ", "\s")
+            ' The key's other characters are escaped, so they match only themselves.
+            Dim keyPattern As String = System.Text.RegularExpressions.Regex.Escape(key).Replace("\ ", "\s")
             ''--------------------------------------------------------------------------------------------------------------|
             ''            !!!!!!!!!РЕГУЛЯРНЫЕ ВЫРАЖЕНИЯ КАРТОЧКА №(К) 1!!!!!!!!                       |
             ''--------------------------------------------------------------------------------------------------------------|
@@ -446,19 +450,16 @@ Namespace XML
             ''строку.	    |в строке     |       |
             ''-------------------------------------------------------------------------------------------|  
 
-            expr = "\s+<add\skey=""" + key + """(.+?)>"
+            expr = "\s+<add\skey=""" + keyPattern + """(.+?)>"
             ''--------------------------------------- Обновляем config item --------------------------------|
             myMatches = FindReplace.GetMatchArrayList(expr, Replaced, RegexExp.FindReplace.regexExpOptions.CMWC, False)
             ' The file is rewritten only when exactly one add element matches. With zero or
             ' several matches the function returns False and the comment is not written.
             If myMatches.Count = 1 Then
-                ' Spaces are restored here so the comment stores the key as typed. The \s form is
-                ' only for matching.
-                key = key.Replace("\s", " ")
                 ' The match includes the leading whitespace and the whole add element. Putting
                 ' CRLF, four spaces and the comment in front of that match places the comment on
                 ' its own line just above the add element, and leaves the element unchanged.
-                Result = FindReplace.Replace(expr, vbCrLf + "    <!-- """ + key + """ " + comments + " -->" + myMatches.Item(0).ToString, Replaced, RegexExp.FindReplace.regexExpOptions.CMWC)
+                Result = FindReplace.Replace(expr, (vbCrLf + "    <!-- """ + key + """ " + comments + " -->" + myMatches.Item(0).ToString).Replace("$", "$$"), Replaced, RegexExp.FindReplace.regexExpOptions.CMWC)
                 ''--------------------------------------- Сохраняем --------------------------------|
                 FilesAndDir.WriteFile(Me.appConfigFile, Result, "")
                 FindReplace = Nothing
@@ -484,7 +485,7 @@ Namespace XML
             ''           |+""" может не быть, а может быть сколько угодно пробелов в строке
             ''-------------------------------------------------------------------------------------------|  
             ''В данном Методе DefineCommentsExpression() мы задаем блок 2 (обновляем расширение ключа "key")
-            Me.expression = "<!--\s+""" + Me.txtSettingKey.Text.Replace(" ", "\s") + """\s+(.+?)-->"
+            Me.expression = "<!--\s+""" + System.Text.RegularExpressions.Regex.Escape(Me.txtSettingKey.Text).Replace("\ ", "\s") + """\s+(.+?)-->"
         End Sub
 
         ''' <summary>

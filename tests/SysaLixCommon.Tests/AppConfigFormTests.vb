@@ -37,9 +37,18 @@ Public Class AppConfigFormTests
             Assert.Matches("<!-- ""Host"" server name -->\s*<add key=""Host"" value=""localhost"" />", System.IO.File.ReadAllText(file))
             Assert.Equal(2, list.Items.Count)
 
+            key.Text = "Password(db)" : value.Text = "pa$$word" : comment.Text = "db password"
+            add.PerformClick()
+            Assert.Matches("<!-- ""Password\(db\)"" db password -->\s*<add key=""Password\(db\)"" value=""pa\$\$word"" />", System.IO.File.ReadAllText(file))
+            comment.Text = ""
+            list.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "Password(db)").Selected = True
+            Assert.Equal("db password", comment.Text)
+
             key.Text = "Port" : value.Text = "9090" : comment.Text = "main port"
             CType(form.Controls("cmdUpdate"), Button).PerformClick()
             Assert.Contains("<add key=""Port"" value=""9090"" />", System.IO.File.ReadAllText(file))
+            ' Password(db) was the last row selected; its comment stays.
+            Assert.Contains("<!-- ""Password(db)"" db password -->", System.IO.File.ReadAllText(file))
 
             CType(form.Controls("cmdUndo"), Button).PerformClick()
             Assert.Equal(System.IO.File.ReadAllText(file & ".old"), System.IO.File.ReadAllText(file))
