@@ -42,6 +42,7 @@ Namespace Draw
 
         g.DrawImage(sourceImage.Image, r, XCoord, YCoord, _
             Width, Height, GraphicsUnit.Pixel)
+        g.Dispose()
 
         Return bmp
 
@@ -290,6 +291,7 @@ Namespace Draw
                 sFile, _
                 info(imageTypes), _
                 eps)
+            imgThumb.Dispose()
 
           End With
 

@@ -60,7 +60,8 @@ Namespace Encryption
             ' but not decrypt.
             Dim Provider As New RSACryptoServiceProvider()
             Provider.FromXmlString(publicPrivateKey)
-            Return Provider.ToXmlString(False) ' Возвращаем открытый ключ (в XML-формате)
+            GetPublicKey = Provider.ToXmlString(False) ' Возвращаем открытый ключ (в XML-формате)
+            Provider.Clear()
         End Function
 
         Public Function Encrypt(ByVal plainText As String, ByVal publicKey As String) As String

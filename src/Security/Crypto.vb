@@ -157,11 +157,11 @@ Namespace Security
 
             Finally
                 Array.Clear(saltByte, 0, saltByte.Length)
-                Array.Clear(hash_in_bytes, 0, hash_in_bytes.Length)
-                Array.Clear(hash_without_salt, 0, hash_without_salt.Length)
-                Array.Clear(clear_in_bytes, 0, clear_in_bytes.Length)
-                Array.Clear(clear_with_salt_salt_and_salt_and_input, 0, clear_with_salt_salt_and_salt_and_input.Length)
-                Array.Clear(hashed_with_salt_in_bytes, 0, hashed_with_salt_in_bytes.Length)
+                If hash_in_bytes IsNot Nothing Then Array.Clear(hash_in_bytes, 0, hash_in_bytes.Length)
+                If hash_without_salt IsNot Nothing Then Array.Clear(hash_without_salt, 0, hash_without_salt.Length)
+                If clear_in_bytes IsNot Nothing Then Array.Clear(clear_in_bytes, 0, clear_in_bytes.Length)
+                If clear_with_salt_salt_and_salt_and_input IsNot Nothing Then Array.Clear(clear_with_salt_salt_and_salt_and_input, 0, clear_with_salt_salt_and_salt_and_input.Length)
+                If hashed_with_salt_in_bytes IsNot Nothing Then Array.Clear(hashed_with_salt_in_bytes, 0, hashed_with_salt_in_bytes.Length)
             End Try
 
         End Function
