@@ -51,8 +51,13 @@ Namespace FileSystemWatcher
           ' Добавляем обработчик события ошибки файловой системы
           ' Включаем генерацию событий
           With myWatcher
-            ' Handlers are attached on every call. A second call on the same instance attaches
-            ' them again, and each change is then reported twice.
+            ' Handlers from an earlier call on the same instance are detached first, so a second
+            ' call does not report each change twice.
+            RemoveHandler .Changed, AddressOf Me.FileChanged
+            RemoveHandler .Created, AddressOf Me.FileChanged
+            RemoveHandler .Deleted, AddressOf Me.FileChanged
+            RemoveHandler .Error, AddressOf Me.FileError
+            RemoveHandler .Renamed, AddressOf Me.FileRenamed
             AddHandler .Changed, AddressOf Me.FileChanged
             AddHandler .Created, AddressOf Me.FileChanged
             AddHandler .Deleted, AddressOf Me.FileChanged
@@ -104,7 +109,7 @@ Namespace FileSystemWatcher
       Catch ex As SystemException
         Return False
       Finally
-        stream.Close()
+        If stream IsNot Nothing Then stream.Close()
         If System.IO.File.Exists(sourceFileName) Then
           If IO.FilesAndDir.GetFileSize(sourceFileName) = 0 Then
             System.IO.File.Delete(sourceFileName)
@@ -114,26 +119,22 @@ Namespace FileSystemWatcher
     End Function
 
     ''' <summary>
-    ''' Tries once. On an exception it waits 0 to 500 ms and tries once more, unless the source is
-    ''' gone.
+    ''' Tries once and returns MoveSafeFile's result. On an exception it waits 0 to 500 ms and
+    ''' returns the result of one more try, or False when the source is gone.
     ''' </summary>
     Public Shared Function MoveSafeFileRepeat(ByVal fileName As String, ByVal destinationFileName As String) As Boolean
       Dim m As New Watcher
       Try
         Try
-          ' Returns True whenever no exception escapes, even when MoveSafeFile returns False.
-          m.MoveSafeFile(fileName, destinationFileName)
-          Return True
+          Return m.MoveSafeFile(fileName, destinationFileName)
         Catch ex As Exception
           ' Rnd is in [0, 1), so Int(501 * Rnd()) is 0 to 500; for example 0.999 gives 500.
           Dim RNDD As Integer = Int(501 * Rnd() + 0)
           System.Threading.Thread.Sleep(RNDD)
-          ' Every path through this Catch reaches End Function without Return, so the result is
-          ' False even when the second attempt succeeds.
           If Not System.IO.File.Exists(fileName) Then
             Exit Try
           End If
-          m.MoveSafeFile(fileName, destinationFileName)
+          Return m.MoveSafeFile(fileName, destinationFileName)
         End Try
       Catch ex As Exception
         Throw New Exception("Ошибка в MoveSafeFile (Безопасное перемещение файла.)" & vbCrLf & _

@@ -38,6 +38,7 @@ Public Class WatcherTests
         Assert.False(w.MoveSafeFile(P("e.txt", ""), P("f.txt")))
         Assert.False(System.IO.File.Exists(P("e.txt")))
         Assert.False(System.IO.File.Exists(P("f.txt")))
+        Assert.False(w.MoveSafeFile(P("none.txt"), P("g.txt")))
     End Sub
 
     <Fact>
@@ -47,5 +48,6 @@ Public Class WatcherTests
         Assert.False(System.IO.File.Exists(P("a.txt")))
         Assert.False(Watcher.MoveSafeFileRepeat(P("none.txt"), P("c.txt")))
         Assert.False(System.IO.File.Exists(P("c.txt")))
+        Assert.False(Watcher.MoveSafeFileRepeat(P("e.txt", ""), P("f.txt")))
     End Sub
 End Class
