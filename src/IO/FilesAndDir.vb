@@ -786,9 +786,9 @@ Namespace IO
             If fileName Is Nothing OrElse contents Is Nothing OrElse contents = "" Then Return False
             Dim fileWrt As System.IO.StreamWriter = Nothing
             Try
-                ' Always replaces the file. The folder is not created, so a missing folder ends in
-                ' False.
-                fileWrt = New StreamWriter(fileName, False, encoding)
+                ' isAppend False replaces the file. The folder is not created, so a missing folder
+                ' ends in False.
+                fileWrt = New StreamWriter(fileName, isAppend, encoding)
                 fileWrt.Write(contents)
                 Return True
             Catch ex As Exception
@@ -883,8 +883,11 @@ Namespace IO
                 Loop
                 ' The whole file is read with the encoding guess and rewritten through the first
                 ' WriteFile. The result is in the default code page and ends with one line break,
-                ' whatever the original encoding was.
-                buffer = FilesAndDir.FileToString(fileName)
+                ' whatever the original encoding was. A failed read throws and leaves the file as
+                ' it was.
+                Dim readError As String = ""
+                buffer = FilesAndDir.FileToString(fileName, readError)
+                If readError <> "" Then Throw New Exception(readError)
                 FilesAndDir.WriteFile(fileName, buffer & textToAppend)
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.AppendTextToFile (добавляем текст к файлу)" & vbCrLf & _
@@ -944,9 +947,10 @@ Namespace IO
                 If WriteStreamToFile(chkStream, destinationFileName) <> "" Then Return False
                 chkStream.Close()
                 ' If the source cannot be deleted, the copy is removed again, so the file stays
-                ' only at the source. Any exception returns False.
+                ' only at the source, and the result is False. Any exception returns False.
                 If FilesAndDir.FileDelete(sourceFileName) = False Then
                     FilesAndDir.FileDelete(destinationFileName)
+                    Return False
                 End If
                 Return True
             Catch

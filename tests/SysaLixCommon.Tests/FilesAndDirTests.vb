@@ -86,7 +86,8 @@ Public Class FilesAndDirTests
         Assert.True(FilesAndDir.WriteFile(P("new/n.txt"), "n", utf8))
         Assert.Equal("abc" & vbCrLf & "d", System.IO.File.ReadAllText(f))
         Assert.True(FilesAndDir.WriteEncodedFile(f, "бв", System.Text.Encoding.Unicode))
-        Assert.Equal("бв", System.IO.File.ReadAllText(f, System.Text.Encoding.Unicode))
+        Assert.True(FilesAndDir.WriteEncodedFile(f, "г", System.Text.Encoding.Unicode, True))
+        Assert.Equal("бвг", System.IO.File.ReadAllText(f, System.Text.Encoding.Unicode))
         Assert.Equal("x;y;", FilesAndDir.ArrayToFile(f, {"x", "y"}, ";"))
         Assert.True(FilesAndDir.AppendToFile(f, "z"))
         FilesAndDir.AppendTextToFile1(f, "!")
@@ -118,6 +119,11 @@ Public Class FilesAndDirTests
         err = ""
         Assert.False(FilesAndDir.WriteFile(dir, "x", err))
         Assert.NotEqual("", err)
+        ' The read fails (the encoding guess's ".u.bak" copy of this UTF-8 file's name is too
+        ' long), so AppendTextToFile1 throws and keeps the text.
+        Dim longName As String = P(New String("ж"c, 125) & ".txt", "ж")
+        Assert.Throws(Of Exception)(Sub() FilesAndDir.AppendTextToFile1(longName, "!"))
+        Assert.Equal("ж", System.IO.File.ReadAllText(longName))
     End Sub
 
     ' L8
@@ -181,6 +187,9 @@ Public Class FilesAndDirTests
     Public Sub MoveFileWithLockFailsWhenTheCopyFails()
         ' /proc/self/mem opens for reading and writing but cannot be read from offset 0.
         Assert.False(FilesAndDir.MoveFileWithLock("/proc/self/mem", P("mem")))
+        ' This one is copied but cannot be deleted: the copy is removed and the result is False.
+        Assert.False(FilesAndDir.MoveFileWithLock("/proc/self/oom_score_adj", P("oom")))
+        Assert.False(System.IO.File.Exists(P("oom")))
     End Sub
 
     <Fact>
