@@ -96,24 +96,25 @@ Namespace IO
 
                         Case ".txt", ".htm", ".html", ".css", ".js", ".config", ".vb", ".snk", ".hhc", ".hhk"
 
-                            Dim sr As System.IO.StreamReader
-                            sr = New System.IO.StreamReader(stream, encoding)
-                            Return sr.ReadToEnd
+                            Using sr As New System.IO.StreamReader(stream, encoding)
+                                Return sr.ReadToEnd
+                            End Using
 
                         Case ".xml"
 
                             ' encoding applies only to the text types. XML is read with
                             ' StreamReader's default UTF-8 with preamble detection.
-                            Dim XmlSR As System.IO.StreamReader
-                            XmlSR = New System.IO.StreamReader(stream)
                             Dim x As New System.Xml.XmlDocument
-                            x.LoadXml(XmlSR.ReadToEnd)
+                            Using XmlSR As New System.IO.StreamReader(stream)
+                                x.LoadXml(XmlSR.ReadToEnd)
+                            End Using
                             Return x
 
                         Case ".ico"
 
                             Dim icon As System.Drawing.Icon
                             icon = New System.Drawing.Icon(stream)
+                            stream.Close()
                             Return icon
 
                         Case ".bmp", ".gif", ".jpg", ".jpeg", ".exif", ".wmf", ".emf", ".png", ".tif", ".tiff"
@@ -762,6 +763,8 @@ Namespace IO
             Catch ex As Exception
                 errorBuffer = ErrorDetails(ex)
                 Return False
+            Finally
+                If writer IsNot Nothing Then writer.Close()
             End Try
         End Function
 
@@ -851,12 +854,13 @@ Namespace IO
                                   ByVal textToAppend As String) As Boolean
             Try
                 ' File.AppendText creates a missing file and appends as UTF-8.
-                Dim sw As TextWriter = File.AppendText(fileName)
-                With sw
-                    .Write(textToAppend)
-                    .Flush()
-                    .Close()
-                End With
+                Using sw As TextWriter = File.AppendText(fileName)
+                    With sw
+                        .Write(textToAppend)
+                        .Flush()
+                        .Close()
+                    End With
+                End Using
                 Return True
             Catch ex As Exception
                 Throw New SystemException("Error in  AppenToFile" & vbCrLf & _
@@ -1036,7 +1040,9 @@ Namespace IO
             ' subKey is opened read-only under HKEY_LOCAL_MACHINE\SOFTWARE, and its "TemplatePath"
             ' value is returned.
             TemplateDir = Soft.OpenSubKey(subKey)
-            Return TemplateDir.GetValue("TemplatePath")
+            GetTemplatePath = TemplateDir.GetValue("TemplatePath")
+            TemplateDir.Close()
+            Soft.Close()
 
         End Function
 
@@ -1322,6 +1328,8 @@ Namespace IO
                        "myStream(Объект steam) = " & myStream.ToString & vbCrLf & _
                        "fileName(Полный путь файла) = " & fileName.ToString & vbCrLf & _
                        vbCrLf & vbCrLf & ErrorDetails(ex)
+            Finally
+                pReader.Close()
             End Try
         End Function
 #End Region
