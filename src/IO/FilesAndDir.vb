@@ -554,9 +554,11 @@ Namespace IO
             Try
                 ' Both files go through the guessing overload, so decoded text is compared: the
                 ' same text stored in UTF-8 and in the default code page compares equal. encoding
-                ' ends up holding the guess for the second file.
-                Dim str1 As String = FileToString(fileName1, "", encoding)
-                Dim str2 As String = FileToString(fileName2, "", encoding)
+                ' ends up holding the guess for the second file. A failed read throws.
+                Dim readError As String = ""
+                Dim str1 As String = FileToString(fileName1, readError, encoding)
+                Dim str2 As String = FileToString(fileName2, readError, encoding)
+                If readError <> "" Then Throw New Exception(readError)
                 If str1 = str2 Then
                     Return True
                 Else
@@ -665,9 +667,11 @@ Namespace IO
                                   ByVal search As String) As Boolean
             Dim currentRegExp As New SysaLix.Common.RegexExp.FindReplace
             Try
-                ' Reads with the encoding guess, so a missing file gives empty text. The result is
-                ' False when the first match is empty.
-                currentRegExp.TextToParse = FileToString(fileName)
+                ' Reads with the encoding guess, so a missing file gives empty text; a failed read
+                ' throws. The result is False when the first match is empty.
+                Dim readError As String = ""
+                currentRegExp.TextToParse = FileToString(fileName, readError)
+                If readError <> "" Then Throw New Exception(readError)
                 If currentRegExp.GetOneMatchByNumber(search, SysaLix.Common.RegexExp.FindReplace.numberMatch.First, RegexExp.FindReplace.regexExpOptions.CMSWC) <> "" Then
                     Return True
                 End If

@@ -73,6 +73,8 @@ Public Class FilesAndDirTests
         Assert.True(FilesAndDir.CompareFiles(P("u.txt"), bom))
         Assert.False(FilesAndDir.CompareFiles(P("u.txt"), P("ascii.txt")))
         Assert.False(FilesAndDir.CompareFiles(P("u.txt"), P("none.txt")))
+        ' Two UTF-8 files whose ".u.bak" names are too long cannot be read: an error, not "equal".
+        Assert.Throws(Of Exception)(Sub() FilesAndDir.CompareFiles(P(New String("ж"c, 125) & ".txt", "ж"), P(New String("ж"c, 124) & "a.txt", "жж")))
     End Sub
 
     ' L7
@@ -135,6 +137,7 @@ Public Class FilesAndDirTests
         Assert.True(FilesAndDir.SearchInFile(f, "t\w+"))
         Assert.False(FilesAndDir.SearchInFile(f, "three"))
         Assert.False(FilesAndDir.SearchInFile(P("none.txt"), "t"))
+        Assert.Throws(Of Exception)(Sub() FilesAndDir.SearchInFile(P(New String("ж"c, 125) & ".txt", "ж"), "ж"))
         Assert.Throws(Of Exception)(Sub() FilesAndDir.ReplaceInFile(f, "", "x"))
         FilesAndDir.ReplaceInFile(P("none.txt"), "1", "x")
         Assert.False(System.IO.File.Exists(P("none.txt")))
