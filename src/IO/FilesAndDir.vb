@@ -96,24 +96,25 @@ Namespace IO
 
                         Case ".txt", ".htm", ".html", ".css", ".js", ".config", ".vb", ".snk", ".hhc", ".hhk"
 
-                            Dim sr As System.IO.StreamReader
-                            sr = New System.IO.StreamReader(stream, encoding)
-                            Return sr.ReadToEnd
+                            Using sr As New System.IO.StreamReader(stream, encoding)
+                                Return sr.ReadToEnd
+                            End Using
 
                         Case ".xml"
 
                             ' encoding applies only to the text types. XML is read with
                             ' StreamReader's default UTF-8 with preamble detection.
-                            Dim XmlSR As System.IO.StreamReader
-                            XmlSR = New System.IO.StreamReader(stream)
                             Dim x As New System.Xml.XmlDocument
-                            x.LoadXml(XmlSR.ReadToEnd)
+                            Using XmlSR As New System.IO.StreamReader(stream)
+                                x.LoadXml(XmlSR.ReadToEnd)
+                            End Using
                             Return x
 
                         Case ".ico"
 
                             Dim icon As System.Drawing.Icon
                             icon = New System.Drawing.Icon(stream)
+                            stream.Close()
                             Return icon
 
                         Case ".bmp", ".gif", ".jpg", ".jpeg", ".exif", ".wmf", ".emf", ".png", ".tif", ".tiff"
@@ -553,9 +554,11 @@ Namespace IO
             Try
                 ' Both files go through the guessing overload, so decoded text is compared: the
                 ' same text stored in UTF-8 and in the default code page compares equal. encoding
-                ' ends up holding the guess for the second file.
-                Dim str1 As String = FileToString(fileName1, "", encoding)
-                Dim str2 As String = FileToString(fileName2, "", encoding)
+                ' ends up holding the guess for the second file. A failed read throws.
+                Dim readError As String = ""
+                Dim str1 As String = FileToString(fileName1, readError, encoding)
+                Dim str2 As String = FileToString(fileName2, readError, encoding)
+                If readError <> "" Then Throw New Exception(readError)
                 If str1 = str2 Then
                     Return True
                 Else
@@ -664,9 +667,11 @@ Namespace IO
                                   ByVal search As String) As Boolean
             Dim currentRegExp As New SysaLix.Common.RegexExp.FindReplace
             Try
-                ' Reads with the encoding guess, so a missing file gives empty text. The result is
-                ' False when the first match is empty.
-                currentRegExp.TextToParse = FileToString(fileName)
+                ' Reads with the encoding guess, so a missing file gives empty text; a failed read
+                ' throws. The result is False when the first match is empty.
+                Dim readError As String = ""
+                currentRegExp.TextToParse = FileToString(fileName, readError)
+                If readError <> "" Then Throw New Exception(readError)
                 If currentRegExp.GetOneMatchByNumber(search, SysaLix.Common.RegexExp.FindReplace.numberMatch.First, RegexExp.FindReplace.regexExpOptions.CMSWC) <> "" Then
                     Return True
                 End If
@@ -762,6 +767,8 @@ Namespace IO
             Catch ex As Exception
                 errorBuffer = ErrorDetails(ex)
                 Return False
+            Finally
+                If writer IsNot Nothing Then writer.Close()
             End Try
         End Function
 
@@ -786,9 +793,9 @@ Namespace IO
             If fileName Is Nothing OrElse contents Is Nothing OrElse contents = "" Then Return False
             Dim fileWrt As System.IO.StreamWriter = Nothing
             Try
-                ' Always replaces the file. The folder is not created, so a missing folder ends in
-                ' False.
-                fileWrt = New StreamWriter(fileName, False, encoding)
+                ' isAppend False replaces the file. The folder is not created, so a missing folder
+                ' ends in False.
+                fileWrt = New StreamWriter(fileName, isAppend, encoding)
                 fileWrt.Write(contents)
                 Return True
             Catch ex As Exception
@@ -851,12 +858,13 @@ Namespace IO
                                   ByVal textToAppend As String) As Boolean
             Try
                 ' File.AppendText creates a missing file and appends as UTF-8.
-                Dim sw As TextWriter = File.AppendText(fileName)
-                With sw
-                    .Write(textToAppend)
-                    .Flush()
-                    .Close()
-                End With
+                Using sw As TextWriter = File.AppendText(fileName)
+                    With sw
+                        .Write(textToAppend)
+                        .Flush()
+                        .Close()
+                    End With
+                End Using
                 Return True
             Catch ex As Exception
                 Throw New SystemException("Error in  AppenToFile" & vbCrLf & _
@@ -883,8 +891,11 @@ Namespace IO
                 Loop
                 ' The whole file is read with the encoding guess and rewritten through the first
                 ' WriteFile. The result is in the default code page and ends with one line break,
-                ' whatever the original encoding was.
-                buffer = FilesAndDir.FileToString(fileName)
+                ' whatever the original encoding was. A failed read throws and leaves the file as
+                ' it was.
+                Dim readError As String = ""
+                buffer = FilesAndDir.FileToString(fileName, readError)
+                If readError <> "" Then Throw New Exception(readError)
                 FilesAndDir.WriteFile(fileName, buffer & textToAppend)
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.AppendTextToFile (добавляем текст к файлу)" & vbCrLf & _
@@ -944,9 +955,10 @@ Namespace IO
                 If WriteStreamToFile(chkStream, destinationFileName) <> "" Then Return False
                 chkStream.Close()
                 ' If the source cannot be deleted, the copy is removed again, so the file stays
-                ' only at the source. Any exception returns False.
+                ' only at the source, and the result is False. Any exception returns False.
                 If FilesAndDir.FileDelete(sourceFileName) = False Then
                     FilesAndDir.FileDelete(destinationFileName)
+                    Return False
                 End If
                 Return True
             Catch
@@ -1032,7 +1044,9 @@ Namespace IO
             ' subKey is opened read-only under HKEY_LOCAL_MACHINE\SOFTWARE, and its "TemplatePath"
             ' value is returned.
             TemplateDir = Soft.OpenSubKey(subKey)
-            Return TemplateDir.GetValue("TemplatePath")
+            GetTemplatePath = TemplateDir.GetValue("TemplatePath")
+            TemplateDir.Close()
+            Soft.Close()
 
         End Function
 
@@ -1318,6 +1332,8 @@ Namespace IO
                        "myStream(Объект steam) = " & myStream.ToString & vbCrLf & _
                        "fileName(Полный путь файла) = " & fileName.ToString & vbCrLf & _
                        vbCrLf & vbCrLf & ErrorDetails(ex)
+            Finally
+                pReader.Close()
             End Try
         End Function
 #End Region
