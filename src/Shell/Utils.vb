@@ -319,45 +319,36 @@ Namespace Shell
                 RegKey.SetValue("", FILE_EXTENTION_DESCRIPTION)
                 RegKey.SetValue("EditFlags", 0)
                 RegKey.SetValue("BrowserFlags", 8)
-                RegKey.Close()
 
                 'set the Icon for this kind of files
                 RegKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(EXE_NAME + "_auto_file\DefaultIcon\")
                 RegKey.SetValue("", DEFAULT_ICON)
-                RegKey.Close()
 
                 'and what needs to be done whith it
                 RegKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(EXE_NAME + "_auto_file\shell\")
                 RegKey.SetValue("", "open")
-                RegKey.Close()
 
                 'register the action and what executable must be used to Open the file
                 RegKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(EXE_NAME + "_auto_file\shell\open\")
                 RegKey.SetValue("", ACTION_NAME)
-                RegKey.Close()
 
                 RegKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(EXE_NAME + "_auto_file\shell\open\command\")
                 RegKey.SetValue("", DEFAULT_OPEN_COMMAND)
-                RegKey.Close()
 
                 'register the action and what application must be launched to Open the file using DDE communication 
                 RegKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(EXE_NAME + "_auto_file\shell\open\ddeexec\Application\")
                 RegKey.SetValue("", EXE_NAME)
-                RegKey.Close()
 
                 RegKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(EXE_NAME + "_auto_file\shell\open\ddeexec\Topic\")
                 RegKey.SetValue("", "system")
-                RegKey.Close()
 
                 'register the application
                 RegKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("Applications\" + EXE_FILE + "\shell\open\command\")
                 RegKey.SetValue("", DEFAULT_OPEN_COMMAND)
-                RegKey.Close()
 
                 'and last make the file extension register itself as the main key
                 RegKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(FILE_EXTENTION_TO_ASSOCIATE)
                 RegKey.SetValue("", EXE_NAME + "_auto_file")
-                RegKey.Close()
             Catch ex As Exception
                 Throw New Exception("" & Chr(13) & Chr(10) & _
                                     "Ошибка в Utils.AssociateFile (Связать расширение файла с приложением)" & Chr(13) & Chr(10) & _
