@@ -7,7 +7,7 @@ Public Class Errors
 
 #Region "Business logic errors"
     ' Ошибки начинаются с #
-    Friend Shared d As String = "Ошибка! "
+    Friend Shared ErrorMessage As String = "Ошибка! "
     ''' <summary>
     ''' General prefix for data errors, kept apart from the per-method texts below.
     ''' </summary>

@@ -5,7 +5,7 @@ Public Class Errors
     ''' <summary>
     ''' Public Shared, so other assemblies can read these prefixes without an instance.
     ''' </summary>
-    Public Shared f As String = "Ошибка! "
+    Public Shared ErrorMessage As String = "Ошибка! "
     Public Shared DataErrors As String = "Ошибка в данных! "
 
     Friend Shared CreateHash_1 As String = "ваше_описание_ошибки"

@@ -3,7 +3,7 @@ Namespace XML
         ''' <summary>
         ''' Same text as Strings.Errors; the trailing space lets it prefix messages directly.
         ''' </summary>
-        Friend Shared i As String = "Ошибка! "
+        Friend Shared ErrorMessage As String = "Ошибка! "
         Friend Shared DataErrors As String = "Ошибка в данных! "
     End Class
 
