@@ -729,7 +729,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
             ''' <summary> Действие над контролом </summary>
             Public ActionName As String
             ''' <summary> Короткое имя контрола </summary>
-            Public СontrolName As String
+            Public ControlName As String
 
         End Structure
 
@@ -795,7 +795,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                 ' Names containing "_Load" are skipped, and IndexOf > 0 ignores a name that begins
                 ' with an underscore.
                 If info.ProcedureName.IndexOf("_") > 0 AndAlso info.ProcedureName.IndexOf("_Load") = -1 Then
-                    info.СontrolName = info.ProcedureName.Substring(0, info.ProcedureName.IndexOf("_"))
+                    info.ControlName = info.ProcedureName.Substring(0, info.ProcedureName.IndexOf("_"))
                 End If
                 ' The prefix is read from the whole procedure name, so "btnOk_Click" gives "btn"
                 ' and then the button action text.

@@ -120,7 +120,7 @@ Public Class DevEnvHelperTests
         Assert.False(H.GetAllProcedureInfo(commented.Replace("'b'", "'c'"), file, project).IsCommentValid)
 
         info = H.GetAllProcedureInfo("    Private Sub btnOk_Click(ByVal sender As Object, ByVal e As EventArgs)", file, project)
-        Assert.Equal("btnOk", info.СontrolName)
+        Assert.Equal("btnOk", info.ControlName)
         Assert.Equal("btn", info.ShortName)
         Assert.Equal("[Кнопка", info.ActionName)
         Assert.StartsWith("#Region  "" btnOk_Click (_)""", info.ProcedureComment)
