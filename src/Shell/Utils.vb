@@ -74,11 +74,10 @@ Namespace Shell
                 psi.FileName = fileName
                 psi.Arguments = arguments
                 psi.WindowStyle = windowStyle
-                Dim newP As New Process()
                 ' With shell execute, Process.Start can return Nothing when an already running
                 ' application takes the request. The WaitForExit call below then fails, and the
                 ' catch block wraps that failure.
-                newP = Process.Start(psi)
+                Dim newP As Process = Process.Start(psi)
                 If wait Then
                     newP.WaitForExit()
                     Return newP.ExitCode
@@ -87,11 +86,11 @@ Namespace Shell
             Catch ex As Exception
                 ' The caught exception is folded into the message text, not kept as
                 ' InnerException, so callers can only inspect it as text.
-                Throw New Exception("Ошибка в Utils.RunAppWait (Ждем окончание процесса, который запустили)" + Chr(13) + Chr(10) + "данные в момент ошибки" + Chr(13) + Chr(10) + _
-                                    "fileName(Запускаемый файл, окончание которого ждем) = " + fileName.ToString + Chr(13) + Chr(10) + _
-                                    "arguments(Параметры для запускаемого файла) = " + arguments.ToString + Chr(13) + Chr(10) + _
-                                    "WindowStyle(Как представлять окно запускаемого приложенияЗапускаемый файл, окончание которого ждем) = " + CType(windowStyle, System.Enum).ToString + Chr(13) + Chr(10) + _
-                                    "Wait(Ждать, не ждать окончания процесса) = " + wait.ToString + Chr(13) + Chr(10) + Chr(13) + Chr(10) + _
+                Throw New Exception("Ошибка в Utils.RunAppWait (Ждем окончание процесса, который запустили)" + vbCrLf + "данные в момент ошибки" + vbCrLf + _
+                                    "fileName(Запускаемый файл, окончание которого ждем) = " + fileName.ToString + vbCrLf + _
+                                    "arguments(Параметры для запускаемого файла) = " + arguments.ToString + vbCrLf + _
+                                    "WindowStyle(Как представлять окно запускаемого приложенияЗапускаемый файл, окончание которого ждем) = " + windowStyle.ToString + vbCrLf + _
+                                    "Wait(Ждать, не ждать окончания процесса) = " + wait.ToString + vbCrLf + vbCrLf + _
                                     FixIt.ErrorDetails(ex))
             End Try
 
@@ -103,19 +102,18 @@ Namespace Shell
                 psi.FileName = fileName
                 psi.Arguments = arguments
                 psi.WindowStyle = windowStyle
-                p = New Process()
                 ' The started process is stored in the field p, not in a local, so that
                 ' KillProcess() on this instance can reach it.
                 p = Process.Start(psi)
                 ' Process.Start returns Nothing when the shell hands the file to an existing
                 ' process. In that case an error is shown and the method returns without waiting.
                 If p Is Nothing Then
-                    Wrapper.ShowError(Errors.StartAppAndWait_1 + Chr(13) + Chr(10) + _
-                                     "Error in Utils.StartAppAndWait " + Chr(13) + Chr(10) + _
-                                     "details: " + Chr(13) + Chr(10) + _
-                                     "fileName = " + fileName.ToString + Chr(13) + Chr(10) + _
-                                     "arguments = " + arguments.ToString + Chr(13) + Chr(10) + _
-                                     "WindowStyle = " + CType(windowStyle, System.Enum).ToString + Chr(13) + Chr(10) + _
+                    Wrapper.ShowError(Errors.StartAppAndWait_1 + vbCrLf + _
+                                     "Error in Utils.StartAppAndWait " + vbCrLf + _
+                                     "details: " + vbCrLf + _
+                                     "fileName = " + fileName.ToString + vbCrLf + _
+                                     "arguments = " + arguments.ToString + vbCrLf + _
+                                     "WindowStyle = " + windowStyle.ToString + vbCrLf + _
                                      "isWait = " + isWait.ToString, Constants.MessageType.Errors, True, False, True)
 
                     Exit Function
@@ -125,11 +123,11 @@ Namespace Shell
                 End If
                 Return True
             Catch ex As Exception
-                Throw New Exception("Ошибка в Utils.StartAppAndWait (Ждем окончание процесса, который запустили)" + Chr(13) + Chr(10) + "данные в момент ошибки" + Chr(13) + Chr(10) + _
-                                    "fileName(Запускаемый файл, окончание которого ждем) = " + fileName.ToString + Chr(13) + Chr(10) + _
-                                    "arguments(Параметры для запускаемого файла) = " + arguments.ToString + Chr(13) + Chr(10) + _
-                                    "WindowStyle(Как представлять окно запускаемого приложенияЗапускаемый файл, окончание которого ждем) = " + CType(windowStyle, System.Enum).ToString + Chr(13) + Chr(10) + _
-                                    "isWait(Ждать, не ждать окончания процесса) = " + isWait.ToString + Chr(13) + Chr(10) + Chr(13) + Chr(10) + _
+                Throw New Exception("Ошибка в Utils.StartAppAndWait (Ждем окончание процесса, который запустили)" + vbCrLf + "данные в момент ошибки" + vbCrLf + _
+                                    "fileName(Запускаемый файл, окончание которого ждем) = " + fileName.ToString + vbCrLf + _
+                                    "arguments(Параметры для запускаемого файла) = " + arguments.ToString + vbCrLf + _
+                                    "WindowStyle(Как представлять окно запускаемого приложенияЗапускаемый файл, окончание которого ждем) = " + windowStyle.ToString + vbCrLf + _
+                                    "isWait(Ждать, не ждать окончания процесса) = " + isWait.ToString + vbCrLf + vbCrLf + _
                                     FixIt.ErrorDetails(ex))
             End Try
 
@@ -178,8 +176,8 @@ Namespace Shell
                 Return True
             Catch ex As Exception
                 ' Only ex.Message is kept; the inner exception and its stack trace are dropped.
-                Throw New System.SystemException("Error in ExecuteFile" + Chr(13) + Chr(10) + _
-                "Please verify that the filename is correct, and that you have read permissions for the desired directory." + Chr(13) + Chr(10) + Chr(13) + Chr(10) + _
+                Throw New System.SystemException("Error in ExecuteFile" + vbCrLf + _
+                "Please verify that the filename is correct, and that you have read permissions for the desired directory." + vbCrLf + vbCrLf + _
                 "Exception: " + ex.Message)
             Finally
 
@@ -200,7 +198,7 @@ Namespace Shell
                 psi.Arguments = arguments
                 psi.UseShellExecute = True
                 ' Nothing waits for Word, and the returned process is not kept.
-                Dim newP As Process = Process.Start(psi)
+                Process.Start(psi)
             Catch ex As Exception
                 Throw New Exception(FixIt.ErrorDetails(ex))
             Finally
@@ -218,7 +216,7 @@ Namespace Shell
                 psi.FileName = "notepad.exe"
                 psi.Arguments = arguments
                 psi.UseShellExecute = True
-                Dim newP As Process = Process.Start(psi)
+                Process.Start(psi)
             Catch ex As Exception
                 Throw New Exception(FixIt.ErrorDetails(ex))
             Finally
@@ -270,12 +268,12 @@ Namespace Shell
                 Next
                 Return False
             Catch ex As Exception
-                Throw New Exception("Error in Utils.KillProcess by window title" + Chr(13) + Chr(10) + _
-                                    "details: " + Chr(13) + Chr(10) + _
-                                    "nameProcess = " + nameProcess.ToString + Chr(13) + Chr(10) + _
-                                    "mainWindowTitle = " + mainWindowTitle.ToString + Chr(13) + Chr(10) + _
-                                    "waitBeforeKill = " + CStr(waitBeforeKill) + Chr(13) + Chr(10) + _
-                                    "isKill = " + isKill.ToString + Chr(13) + Chr(10) + Chr(13) + Chr(10) + _
+                Throw New Exception("Error in Utils.KillProcess by window title" + vbCrLf + _
+                                    "details: " + vbCrLf + _
+                                    "nameProcess = " + nameProcess.ToString + vbCrLf + _
+                                    "mainWindowTitle = " + mainWindowTitle.ToString + vbCrLf + _
+                                    "waitBeforeKill = " + CStr(waitBeforeKill) + vbCrLf + _
+                                    "isKill = " + isKill.ToString + vbCrLf + vbCrLf + _
                                     FixIt.ErrorDetails(ex))
             End Try
 
@@ -299,8 +297,8 @@ Namespace Shell
                 Next
                 Return True
             Catch ex As Exception
-                Throw New Exception("Ошибка в Utils.KillAllProcess (Убить процесс по имени программы и Заголовку главного окна)" + Chr(13) + Chr(10) + "данные в момент ошибки" + Chr(13) + Chr(10) + _
-                                    "nameProcess( Имя программы, как оно появляется Диспетчере задач ) = " + nameProcess.ToString + Chr(13) + Chr(10) + Chr(13) + Chr(10) + _
+                Throw New Exception("Ошибка в Utils.KillAllProcess (Убить процесс по имени программы и Заголовку главного окна)" + vbCrLf + "данные в момент ошибки" + vbCrLf + _
+                                    "nameProcess( Имя программы, как оно появляется Диспетчере задач ) = " + nameProcess.ToString + vbCrLf + vbCrLf + _
                                     FixIt.ErrorDetails(ex))
             End Try
 
@@ -350,16 +348,16 @@ Namespace Shell
                 RegKey = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(FILE_EXTENTION_TO_ASSOCIATE)
                 RegKey.SetValue("", EXE_NAME + "_auto_file")
             Catch ex As Exception
-                Throw New Exception("" & Chr(13) & Chr(10) & _
-                                    "Ошибка в Utils.AssociateFile (Связать расширение файла с приложением)" & Chr(13) & Chr(10) & _
-                                    "данные в момент ошибки" & Chr(13) & Chr(10) & _
-                                    "FILE_EXTENTION_TO_ASSOCIATE( Расширение файла ) = " & FILE_EXTENTION_TO_ASSOCIATE.ToString & Chr(13) & Chr(10) & _
-                                    "FILE_EXTENTION_DESCRIPTION( Описание расширения ) = " & FILE_EXTENTION_DESCRIPTION.ToString & Chr(13) & Chr(10) & _
-                                    "EXE_NAME( Имя приложения ) = " & EXE_NAME.ToString & Chr(13) & Chr(10) & _
-                                    "EXE_FILE( Имя файла для обработки расширения ) = " & EXE_FILE.ToString & Chr(13) & Chr(10) & _
-                                    "DEFAULT_OPEN_COMMAND( Путь к приложению ) = " & DEFAULT_OPEN_COMMAND.ToString & Chr(13) & Chr(10) & _
-                                    "DEFAULT_ICON( Иконка для расширения ) = " & DEFAULT_ICON.ToString & Chr(13) & Chr(10) & _
-                                    "ACTION_NAME( Действие для расширения ) = " & ACTION_NAME.ToString & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & _
+                Throw New Exception("" & vbCrLf & _
+                                    "Ошибка в Utils.AssociateFile (Связать расширение файла с приложением)" & vbCrLf & _
+                                    "данные в момент ошибки" & vbCrLf & _
+                                    "FILE_EXTENTION_TO_ASSOCIATE( Расширение файла ) = " & FILE_EXTENTION_TO_ASSOCIATE.ToString & vbCrLf & _
+                                    "FILE_EXTENTION_DESCRIPTION( Описание расширения ) = " & FILE_EXTENTION_DESCRIPTION.ToString & vbCrLf & _
+                                    "EXE_NAME( Имя приложения ) = " & EXE_NAME.ToString & vbCrLf & _
+                                    "EXE_FILE( Имя файла для обработки расширения ) = " & EXE_FILE.ToString & vbCrLf & _
+                                    "DEFAULT_OPEN_COMMAND( Путь к приложению ) = " & DEFAULT_OPEN_COMMAND.ToString & vbCrLf & _
+                                    "DEFAULT_ICON( Иконка для расширения ) = " & DEFAULT_ICON.ToString & vbCrLf & _
+                                    "ACTION_NAME( Действие для расширения ) = " & ACTION_NAME.ToString & vbCrLf & vbCrLf & vbCrLf & _
                                     FixIt.ErrorDetails(ex))
 
             End Try
@@ -386,10 +384,10 @@ Namespace Shell
                 ' IntPtr.Zero means no process with that title was found.
                 Return 0
             Catch ex As Exception
-                Throw New Exception("Error in Utils.FindProcess by window title" + Chr(13) + Chr(10) + _
-                                    "details: " + Chr(13) + Chr(10) + _
-                                    "nameProcess = " + nameProcess.ToString + Chr(13) + Chr(10) + _
-                                    "mainWindowTitle = " + mainWindowTitle.ToString + Chr(13) + Chr(10) + Chr(13) + Chr(10) + _
+                Throw New Exception("Error in Utils.FindProcess by window title" + vbCrLf + _
+                                    "details: " + vbCrLf + _
+                                    "nameProcess = " + nameProcess.ToString + vbCrLf + _
+                                    "mainWindowTitle = " + mainWindowTitle.ToString + vbCrLf + vbCrLf + _
                                     FixIt.ErrorDetails(ex))
             End Try
 
