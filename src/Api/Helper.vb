@@ -53,7 +53,7 @@ Public Class Helper
         ' One extra character is for the terminating null. For example, "C:\Program Files" (16
         ' characters) gives a buffer of 17 nulls.
         mLen = longPath.Length + 1
-        mString = New String(Chr(0), mLen)
+        mString = New String(ControlChars.NullChar, mLen)
 
         Try
 
@@ -90,7 +90,7 @@ Public Class Helper
 
         'find the occurrence of the first character with an ASCII 
         'value of 0
-        iPos = mString.IndexOf(Chr(0))
+        iPos = mString.IndexOf(ControlChars.NullChar)
         ' delete everything after the found character because
         'everything is returned in the buffer
         StripPath = mString.Remove(iPos, mString.Length - iPos)

@@ -413,8 +413,8 @@ Namespace IO
                     ' Normalizes line breaks: CRLF, then a lone CR, becomes LF, so CRLF, CR and LF
                     ' text all split into their lines and a blank line stays an empty element. A
                     ' trailing break leaves a trailing empty element.
-                    text = text.Replace(Chr(13) + Chr(10), Chr(10)).Replace(Chr(13), Chr(10))
-                    separator = Chr(10)
+                    text = text.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf)
+                    separator = vbLf
                 End If
                 ' Only the first character of separator is used; ";;" splits on ";".
                 arrList = text.Split(CChar(separator))
@@ -727,7 +727,7 @@ Namespace IO
                 ' Basic runtime file functions.
                 FileOpen(fileNumber, fileName, OpenMode.Output)
                 '3 ...Записываем в файл 
-                PrintLine(fileNumber, contents.TrimEnd(Chr(10)).TrimEnd(Chr(13)))
+                PrintLine(fileNumber, contents.TrimEnd(ControlChars.Lf).TrimEnd(ControlChars.Cr))
                 FileClose(fileNumber)
                 Return True
             Catch ex As Exception

@@ -22,7 +22,7 @@ Public Class HtmlHelper
         ' vbNewLine is two characters, so padding to indent + 2 appends exactly indent tabs:
         ' indent 3 gives CR LF and three tabs. An indent of 0 or less adds none, and below -2
         ' PadRight throws ArgumentOutOfRangeException.
-        sb.Append(vbNewLine.PadRight(indent + 2, Chr(9)))
+        sb.Append(vbNewLine.PadRight(indent + 2, ControlChars.Tab))
         sb.Append("<").Append(element).Append(">")
         Return sb.ToString
     End Function
@@ -33,7 +33,7 @@ Public Class HtmlHelper
     ''' </summary>
     Public Shared Function WriteElement(ByVal element As String, ByVal elementValue As String, ByVal indent As Integer) As String
         Dim sb As New System.Text.StringBuilder(element.Trim.Length + elementValue.Trim.Length + 20)
-        sb.Append(vbNewLine.PadRight(indent + 2, Chr(9)))
+        sb.Append(vbNewLine.PadRight(indent + 2, ControlChars.Tab))
         sb.Append("<").Append(element).Append(">")
         sb.Append(CleanXmlString(elementValue))
         sb.Append("</").Append(element).Append(">")
@@ -189,7 +189,7 @@ Public Class HtmlHelper
                 aResult(s) = aResult(s).Replace("style=", "").Replace("width=", "").Replace("height=", "").Replace("border=", "")
                 aResult(s) = aResult(s).Trim("'"c)
                 aResult(s) = aResult(s).Trim("'"c)
-                aResult(s) = aResult(s).Trim(Chr(10)).Trim(Chr(0))
+                aResult(s) = aResult(s).Trim(ControlChars.Lf).Trim(ControlChars.NullChar)
                 ' Each Trim removes only its own character from both ends, so the order matters. A
                 ' group 3 value of "img.png" followed by a space loses the space first, then the
                 ' quotes, leaving img.png.
@@ -202,7 +202,7 @@ Public Class HtmlHelper
                 Else
                     aResult(s) = aResult(s).Trim("'"c).Trim(""""c)
                 End If
-                aResult(s) = aResult(s).Trim(Chr(10)).Trim(Chr(13))
+                aResult(s) = aResult(s).Trim(ControlChars.Lf).Trim(ControlChars.Cr)
                 Select Case typeRef
                     Case HrefType.External
                         If aResult(s).IndexOf("http://") <> -1 OrElse aResult(s).IndexOf("ftp://") <> -1 Then
