@@ -405,8 +405,6 @@ Namespace IO
                 Case Codes.UTF32
                     stEncoding = System.Text.Encoding.UTF32
             End Select
-            Dim arrList() As String
-
             Try
                 Dim text As String = FileToString(fileName, stEncoding)
                 If separator = vbCrLf Then
@@ -417,8 +415,7 @@ Namespace IO
                     separator = vbLf
                 End If
                 ' Only the first character of separator is used; ";;" splits on ";".
-                arrList = text.Split(CChar(separator))
-                Return arrList
+                Return text.Split(CChar(separator))
             Catch ex As Exception
                 Throw New Exception(ErrorDetails(ex))
             Finally
@@ -592,16 +589,16 @@ Namespace IO
         Public Shared Function StreamUtfToString(ByVal fileStream As System.IO.StreamReader) As String
             Dim buff As String 'Буфер файла
             Dim encoding As New System.Text.UTF8Encoding
-            Dim cp1251() As Byte
+            Dim utf8Bytes() As Byte
             Dim i As Integer
             Try
                 buff = fileStream.ReadToEnd
-                cp1251 = encoding.GetBytes(buff)
+                utf8Bytes = encoding.GetBytes(buff)
                 ' Both exits return the same text; the scan only decides whether a debug line is
                 ' written and the reader closed. When no byte matches, the reader stays open for
                 ' the caller.
-                For i = 0 To cp1251.GetUpperBound(0)
-                    If cp1251(i) = 208 Or cp1251(i) = 209 Then
+                For i = 0 To utf8Bytes.GetUpperBound(0)
+                    If utf8Bytes(i) = 208 Or utf8Bytes(i) = 209 Then
                         System.Diagnostics.Debug.WriteLine("UTF8 файл")
                         fileStream.Close()
                         Return buff
@@ -825,7 +822,7 @@ Namespace IO
 
         Public Shared Function ReadFileStream(ByVal fileStream As FileStream) As String
             Dim s As String = Nothing
-            Dim ps As New StreamReader(DirectCast(fileStream, Stream))
+            Dim ps As New StreamReader(fileStream)
             Try
                 ' Rewinds to the start whatever the stream position. Lines are rejoined with
                 ' Environment.NewLine, so CR, LF and CRLF all come out as CRLF, with one added
@@ -1094,7 +1091,7 @@ Namespace IO
             ' thread's culture is used.
             Select Case Info
                 Case "CurrencyDecimalSeparator"
-                    GetCurrentCultureInfo = CStr(Culture.NumberFormat.CurrencyDecimalSeparator)
+                    GetCurrentCultureInfo = Culture.NumberFormat.CurrencyDecimalSeparator
                 Case Else
                     GetCurrentCultureInfo = ""
             End Select
@@ -1110,7 +1107,7 @@ Namespace IO
 
             Try
                 Dim aFi As New FileInfo(fileName)
-                Return CLng(CStr(aFi.Length))
+                Return aFi.Length
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.GetFileSize (Возвращаем размер файла)" & vbCrLf & _
                        "данные в момент ошибки" & vbCrLf & _
@@ -1134,9 +1131,9 @@ Namespace IO
                     ' Array.Sort on strings compares with the current culture.
                     Array.Sort(arrFile)
                     If arrFile.GetUpperBound(0) - numberKeep >= 0 Then
-                        For currentindex = 0 To arrFile.GetUpperBound(0) - numberKeep
+                        For currentIndex = 0 To arrFile.GetUpperBound(0) - numberKeep
                             ' Failed deletions are ignored and the result is still True.
-                            Filedelete(arrFile(currentindex))
+                            FileDelete(arrFile(currentIndex))
                         Next
                     End If
                 End If
@@ -1296,7 +1293,7 @@ Namespace IO
             If System.IO.File.Exists(fileName) Then
                 System.IO.File.Delete(fileName)
             End If
-            Dim pReader As System.IO.BinaryWriter = New System.IO.BinaryWriter(System.IO.File.Open(fileName, System.IO.FileMode.CreateNew))
+            Dim writer As System.IO.BinaryWriter = New System.IO.BinaryWriter(System.IO.File.Open(fileName, System.IO.FileMode.CreateNew))
             Dim data As Byte() = New Byte(1023) {} ' считываем файл партиями по 1 Kb 
             Dim count As Integer = 1
             Dim pos As Integer
@@ -1306,9 +1303,9 @@ Namespace IO
                 ' Length.
                 If myStream.Length < data.Length Then
                     count = myStream.Read(data, 0, data.Length)
-                    pReader.Seek(0, SeekOrigin.Begin)
-                    pReader.Write(data, 0, CInt(myStream.Length))
-                    pReader.Close()
+                    writer.Seek(0, SeekOrigin.Begin)
+                    writer.Write(data, 0, CInt(myStream.Length))
+                    writer.Close()
                     Return ""
                 End If
                 ' Copies in 1024-byte blocks from the stream's current position until Read returns
@@ -1321,10 +1318,10 @@ Namespace IO
                     If count = 0 Then
                         Exit While
                     End If
-                    pReader.Seek(pos - count, SeekOrigin.Begin)
-                    pReader.Write(data, 0, count)
+                    writer.Seek(pos - count, SeekOrigin.Begin)
+                    writer.Write(data, 0, count)
                 End While
-                pReader.Close()
+                writer.Close()
                 Return ""
             Catch ex As Exception
                 Return "Ошибка в WriteFileStream (Из потока создаю файл.)" & vbCrLf & _
@@ -1333,7 +1330,7 @@ Namespace IO
                        "fileName(Полный путь файла) = " & fileName.ToString & vbCrLf & _
                        vbCrLf & vbCrLf & ErrorDetails(ex)
             Finally
-                pReader.Close()
+                writer.Close()
             End Try
         End Function
 #End Region
@@ -1483,7 +1480,6 @@ Namespace IO
             ' "abc.txt".
             Dim badCharacters As String = ">" & ",<" & ",&" & ",/" & ",\" & _
                        ",:" & ",|" & ",?" & ",*" & ","""
-            Dim result As String
             Dim loopCounter As Short
 
             Try
@@ -1493,8 +1489,7 @@ Namespace IO
                     fileName = Replace(fileName, arrbadCharacter(loopCounter), "")
                 Next loopCounter
 
-                result = Replace(fileName, ",", "")
-                Return result
+                Return Replace(fileName, ",", "")
             Catch ex As Exception
                 Throw New Exception("Ошибка в FilesAndDir.GetSafeFileName (Все плохие символы для имени файла - удаляются)" & vbCrLf & _
                             "данные в момент ошибки" & vbCrLf & _
