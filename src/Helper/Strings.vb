@@ -912,7 +912,6 @@ Public Class Strings
     Public Shared Function SafeFileName(fileName As String) As String
         Dim separator As String
         Dim counter As Int32
-        Dim writeLines As String
         Dim arrSeparator() As String
         Try
             ' The list is split on commas, so the comma cannot be listed itself and is removed
@@ -923,8 +922,7 @@ Public Class Strings
                 fileName = fileName.Replace(arrSeparator(counter), "")
             Next
             ' Characters are removed, not replaced. For example, "a/b:c" becomes "abc".
-            writeLines = Replace(fileName, ",", "")
-            Return writeLines
+            Return Replace(fileName, ",", "")
         Catch ex As Exception
             Throw New Exception("SafeFileName - неправильные данные  - " & vbNewLine & _
                                 "Ваши данные в формате ИМЯ=ЗНАЧЕНИЕ или еще что-то" & vbNewLine & _
@@ -987,7 +985,6 @@ Public Class Strings
     ''' UNICODE (wide = True) - каждый байт через ChrW
     Public Shared Function BytesToString(bytes() As Byte, _
                                          Optional wide As Boolean = False) As String
-        Dim result As String
         Dim strBuilder As New System.Text.StringBuilder
         Dim i As Int32
         Try
@@ -1000,8 +997,7 @@ Public Class Strings
                     strBuilder = strBuilder.Append(Chr(bytes(i)))
                 End If
             Next
-            result = strBuilder.ToString
-            Return result
+            Return strBuilder.ToString
         Catch ex As Exception
             Throw New Exception("Ошибка в Strings.BytesToString (Массив байт преобразую в строку)" & vbNewLine & _
                          "данные в момент ошибки" & vbNewLine & _
@@ -1019,7 +1015,7 @@ Public Class Strings
         If bytes Is Nothing Then Return ""
         Dim result As String = ""
         Dim i As Integer
-        Dim arrName As String
+        Dim methodName As String
         Try
             For i = LBound(bytes) To UBound(bytes)
                 If isFilter Then
@@ -1040,10 +1036,10 @@ Public Class Strings
             Next
             Return result
         Catch ex As Exception
-            arrName = System.Reflection.MethodBase.GetCurrentMethod.Name
+            methodName = System.Reflection.MethodBase.GetCurrentMethod.Name
             Throw New Exception("bytes(Массив байт) = " & bytes.ToString & vbNewLine & _
                                 Errors.BytesToString1_1 & _
-                                Stringss.ErrorIn & arrName & " " & _
+                                Stringss.ErrorIn & methodName & " " & _
                                 Stringss.TTBytesToString1 & vbNewLine & _
                                 Stringss.ErrorDetails & _
                                 "bytes(Массив байт) = " & bytes.ToString & vbNewLine & _
@@ -1152,9 +1148,8 @@ Public Class Strings
                                              Optional isToFrom As Boolean = True) As String
         If input Is Nothing OrElse input = "" Then Return ""
         Dim charR() As Char
-        Dim result As String
         Dim i As Integer
-        Dim errorName As String
+        Dim methodName As String
         Try
             charR = input.ToCharArray
             input = ""
@@ -1173,11 +1168,10 @@ Public Class Strings
             For i = 0 To charR.Length - 1
                 input &= charR(i)
             Next
-            result = input
-            Return result
+            Return input
         Catch ex As Exception
-            errorName = System.Reflection.MethodBase.GetCurrentMethod.Name
-            Throw New Exception(Stringss.ErrorIn & errorName & " " & _
+            methodName = System.Reflection.MethodBase.GetCurrentMethod.Name
+            Throw New Exception(Stringss.ErrorIn & methodName & " " & _
                                 Stringss.TTConvert1251To8859 & vbNewLine & _
                                 Stringss.ErrorDetails & _
                                 "input( Входная строка ) = " & input.ToString & vbNewLine & _
@@ -1233,7 +1227,7 @@ Public Class Strings
     ''  arr1()( Массив строк )   arr2()( Массив строк )   Out: arr1()( Массив строк )  
     Public Shared Function AddArray(arr1() As String, arr2() As String) As String()
         Dim count, i As Integer
-        Dim arrName As String
+        Dim methodName As String
         ' When either array is Nothing or empty, the other array is returned as the same instance,
         ' not a copy.
         If arr1 Is Nothing OrElse arr1.Length = 0 Then Return arr2
@@ -1249,8 +1243,8 @@ Public Class Strings
             Next
             Return arr1
         Catch ex As Exception
-            arrName = System.Reflection.MethodBase.GetCurrentMethod.Name
-            Throw New Exception(Stringss.ErrorIn & arrName & " " & _
+            methodName = System.Reflection.MethodBase.GetCurrentMethod.Name
+            Throw New Exception(Stringss.ErrorIn & methodName & " " & _
                                 Stringss.TTAddArray & vbNewLine & _
                                 Stringss.ErrorDetails & _
                                 "arr1()( Массив строк ) " & vbNewLine & _
@@ -1263,7 +1257,7 @@ Public Class Strings
         If padFile Is Nothing Then Return CInt("")
         Dim regExpr As FindReplace
         Dim version As String
-        Dim arrName As String
+        Dim methodName As String
         Try
             If Not File.Exists(padFile) Then Return CInt("")
             regExpr = New FindReplace(IO.FilesAndDir.FileToString(padFile, Encoding.UTF8))
@@ -1275,8 +1269,8 @@ Public Class Strings
             version = version.Replace("<Program_Version>", "").Replace("</Program_Version>", "").Replace(".", "")
             Return CInt(version)
         Catch ex As Exception
-            arrName = System.Reflection.MethodBase.GetCurrentMethod.Name
-            Throw New Exception(Stringss.ErrorIn & arrName & " " & _
+            methodName = System.Reflection.MethodBase.GetCurrentMethod.Name
+            Throw New Exception(Stringss.ErrorIn & methodName & " " & _
                                 Stringss.TTGetVersionFromPAD & vbNewLine & _
                                 Stringss.ErrorDetails & _
                                 "padFile( Portable Application Description полный путь файла ) = " & padFile.ToString() & vbNewLine & _
