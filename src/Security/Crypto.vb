@@ -64,7 +64,7 @@ Namespace Security
             Dim input_in_bytes As Byte() = System.Text.Encoding.Unicode.GetBytes(input)
             Dim hash_and_salt As Byte() = Nothing
             Dim salt_and_input As Byte() = Nothing
-            Dim hash_salt_and_input_base64 As String
+            Dim hash_and_salt_base64 As String
 
             Try
                 ' Сolud thread conflict and deadlock occures
@@ -89,7 +89,7 @@ Namespace Security
                 hash_and_salt = New Byte(saltByte.Length + hashByte.Length - 1) {}
                 System.Buffer.BlockCopy(saltByte, 0, hash_and_salt, 0, saltByte.Length)
                 System.Buffer.BlockCopy(hashByte, 0, hash_and_salt, saltByte.Length, hashByte.Length)
-                hash_salt_and_input_base64 = Convert.ToBase64String(hash_and_salt)
+                hash_and_salt_base64 = Convert.ToBase64String(hash_and_salt)
             Finally
                 ' Buffers are wiped so hashed input and salt do not linger in memory.
                 Array.Clear(saltByte, 0, saltByte.Length)
@@ -97,7 +97,7 @@ Namespace Security
                 Array.Clear(input_in_bytes, 0, input_in_bytes.Length)
                 Array.Clear(salt_and_input, 0, salt_and_input.Length)
             End Try
-            Return hash_salt_and_input_base64
+            Return hash_and_salt_base64
         End Function
 
         ''' <summary>
@@ -109,7 +109,7 @@ Namespace Security
             Dim saltByte As Byte() = New Byte(HASH_SALT_SIZE - 1) {}
             Dim hash_in_bytes As Byte() = Nothing
             Dim hash_without_salt As Byte() = Nothing
-            Dim clear_with_salt_salt_and_salt_and_input As Byte() = Nothing
+            Dim salt_and_clear As Byte() = Nothing
             Dim clear_in_bytes As Byte() = Nothing
             Dim hashed_with_salt_in_bytes As Byte() = Nothing
             Dim result As Boolean = False
@@ -123,15 +123,15 @@ Namespace Security
                 System.Buffer.BlockCopy(hash_in_bytes, saltByte.Length, hash_without_salt, 0, hash_in_bytes.Length - saltByte.Length)
 
                 ' Length * 2 equals the UTF-16 byte count that GetBytes produces below.
-                clear_with_salt_salt_and_salt_and_input = New Byte(saltByte.Length + clearText.Length * 2 - 1) {}
+                salt_and_clear = New Byte(saltByte.Length + clearText.Length * 2 - 1) {}
                 clear_in_bytes = System.Text.Encoding.Unicode.GetBytes(clearText)
 
-                System.Buffer.BlockCopy(saltByte, 0, clear_with_salt_salt_and_salt_and_input, 0, saltByte.Length)
-                System.Buffer.BlockCopy(clear_in_bytes, 0, clear_with_salt_salt_and_salt_and_input, saltByte.Length, clear_in_bytes.Length)
+                System.Buffer.BlockCopy(saltByte, 0, salt_and_clear, 0, saltByte.Length)
+                System.Buffer.BlockCopy(clear_in_bytes, 0, salt_and_clear, saltByte.Length, clear_in_bytes.Length)
 
                 Dim hashMachine As New SHA256Managed()
                 Try
-                    hashed_with_salt_in_bytes = hashMachine.ComputeHash(clear_with_salt_salt_and_salt_and_input)
+                    hashed_with_salt_in_bytes = hashMachine.ComputeHash(salt_and_clear)
                 Finally
                     hashMachine.Clear()
                 End Try
@@ -160,7 +160,7 @@ Namespace Security
                 If hash_in_bytes IsNot Nothing Then Array.Clear(hash_in_bytes, 0, hash_in_bytes.Length)
                 If hash_without_salt IsNot Nothing Then Array.Clear(hash_without_salt, 0, hash_without_salt.Length)
                 If clear_in_bytes IsNot Nothing Then Array.Clear(clear_in_bytes, 0, clear_in_bytes.Length)
-                If clear_with_salt_salt_and_salt_and_input IsNot Nothing Then Array.Clear(clear_with_salt_salt_and_salt_and_input, 0, clear_with_salt_salt_and_salt_and_input.Length)
+                If salt_and_clear IsNot Nothing Then Array.Clear(salt_and_clear, 0, salt_and_clear.Length)
                 If hashed_with_salt_in_bytes IsNot Nothing Then Array.Clear(hashed_with_salt_in_bytes, 0, hashed_with_salt_in_bytes.Length)
             End Try
 
@@ -183,9 +183,9 @@ Namespace Security
             End If
 
             Try
-                Dim hashvalue As Byte() = uEncode.GetBytes(source)
+                Dim bytes As Byte() = uEncode.GetBytes(source)
                 Dim SHA1 As New SHA1CryptoServiceProvider
-                hash = SHA1.ComputeHash(hashvalue)
+                hash = SHA1.ComputeHash(bytes)
                 CreateHash = Convert.ToBase64String(hash)
             Catch ex As Exception
                 sFuncName = System.Reflection.MethodBase.GetCurrentMethod().Name
