@@ -354,7 +354,7 @@ Namespace RegexExp
         Public Function ReplaceMatchItSelf(ByVal regexExp As String, ByVal replacement As String, Optional ByRef bError As Boolean = False, Optional ByVal regexOption As regexExpOptions = regexExpOptions.CMSWC) As String
             Try
                 Dim fndArr() As String
-                Dim HashCode As Collections.Hashtable
+                Dim uniqueMatches As Collections.Hashtable
                 Dim i As Int16
                 Try
                     Dim regEx As Regex = regexEnums(regexExp, regexOption)
@@ -386,15 +386,14 @@ Namespace RegexExp
                     'и ответная строка не содержит выражений совпадающих с используемыми в ХЭШ
                     'получаем ХЭШ в котором будут только те совпадения, которые по образцу не содержатся
                     'в других совпадениях по образцу
-                    HashCode = Common.Helper.Strings.ArrayToHashTable(fndArr, Nothing, "></\><", False, "")
+                    uniqueMatches = Common.Helper.Strings.ArrayToHashTable(fndArr, Nothing, "></\><", False, "")
                     'заполняем массив данными ХЭШки
-                    fndArr = Common.Helper.Strings.HashTableToArray(HashCode, "?")
+                    fndArr = Common.Helper.Strings.HashTableToArray(uniqueMatches, "?")
 
                     Dim sReplacement As String
 
                     For i = 0 To fndArr.GetUpperBound(0)
                         If fndArr(i) IsNot Nothing Then
-                            sReplacement = fndArr(i)
                             ' Each occurrence of the token "></\str/\regex/\><" in replacement is
                             ' swapped for the found text, so the replacement can wrap or repeat
                             ' what was found.
@@ -631,8 +630,7 @@ Namespace RegexExp
                 Dim regEx As Regex = regexEnums(RegexExp, regexOption)
                 ' A MatchCollection is filled as it is read, so exceptions raised while matching
                 ' surface when the caller enumerates it, outside this Try.
-                Dim mt As MatchCollection = regEx.Matches(Me.m_TextToParse)
-                Return mt
+                Return regEx.Matches(Me.m_TextToParse)
 
             Catch exp As Exception
                 Throw New Exception("Ошибка в FindReplace.GetMatchCollection (Получить MatchCollection совпадших с образцом)" & vbNewLine & _
@@ -748,8 +746,7 @@ Namespace RegexExp
             If TextToParse Is Nothing OrElse TextToParse = "" OrElse regexString Is Nothing OrElse regexString = "" Then Return Nothing
 
             Try
-                Dim ArList As New ArrayList
-                ArList = GetMatchArrayList(regexString, isError, regexOption)
+                Dim ArList As ArrayList = GetMatchArrayList(regexString, isError, regexOption)
                 ' On a bad pattern the list holds the error message, not a match.
                 If isError Then Return Nothing
                 If ArList Is Nothing Or ArList.Count = 0 Then
@@ -784,7 +781,7 @@ Namespace RegexExp
             If regex Is Nothing OrElse regex = "" Then Return TextToParse
             If TextToParse Is Nothing Or TextToParse = "" Then Return ""
 
-            Dim ArList As New ArrayList
+            Dim ArList As ArrayList
 
             Try
                 ' On a bad pattern the list holds the error message; it is thrown, not returned.
@@ -888,14 +885,14 @@ Namespace RegexExp
                 Next iFiles
                 ' True when at least one file changed.
                 Return allowReplacement
-            Catch expression As Exception
+            Catch ex As Exception
                 Throw New Exception("Ошибка в FindReplace.RegexFolderReplacement (Получаю массив файлов, делаю в них замены согласно REGEX.)" & vbNewLine & _
                 "данные в момент ошибки" & vbNewLine & _
                 "fileList(Список файлов >=1) = " & fileList.ToString & vbNewLine & _
                 "expressions(Массив пар Regex#regexOption#замена) = " & expressions.ToString & vbNewLine & _
                 "separator(Разделитель значений в выражении expression) = " & separator.ToString & vbNewLine & _
                 vbNewLine & _
-                Logger.FixIt.ErrorDetails(expression))
+                Logger.FixIt.ErrorDetails(ex))
             End Try
         End Function
 
@@ -937,14 +934,14 @@ Namespace RegexExp
                     End If
                 Next
                 Return input
-            Catch expression As Exception
+            Catch ex As Exception
                 Throw New Exception("Ошибка в FindReplace.RegexsStringReplacement (Получаю строку, делаю в ний замены согласно REGEX.)" & vbNewLine & _
                 "данные в момент ошибки" & vbNewLine & _
                 "input(Строка для замены, согласно regex выражению) = " & input.ToString & vbNewLine & _
                 "expressions(Массив пар Regex#regexOption#замена) = " & expressions.ToString & vbNewLine & _
                 "separator(Разделитель значений в выражении expression) = " & separator.ToString & vbNewLine & _
                 vbNewLine & _
-                Logger.FixIt.ErrorDetails(expression))
+                Logger.FixIt.ErrorDetails(ex))
             End Try
         End Function
 
@@ -994,13 +991,13 @@ Namespace RegexExp
                     Next
                 End If
                 Return input
-            Catch expression As Exception
+            Catch ex As Exception
                 Throw New Exception("Error in в FindReplace.RegexReplacement" & _
                     vbNewLine & "details :" & vbNewLine & _
                     "input = " & input.ToString() & vbNewLine & _
                     "arrRegex(" & vbNewLine & _
                     "separator = " & separator.ToString() & vbNewLine & vbNewLine & _
-                    Logger.FixIt.ErrorDetails(expression))
+                    Logger.FixIt.ErrorDetails(ex))
             Finally
                 If Not handle Is Nothing Then
                     handle = Nothing
@@ -1101,13 +1098,13 @@ Namespace RegexExp
                     regexOptionsNumber = tmpRegexOptionsNumber Or regexOptionsNumber
                 Next
                 Return regexOptionsNumber
-            Catch expression As Exception
+            Catch ex As Exception
                 Dim methodBaseName As String
                 methodBaseName = System.Reflection.MethodBase.GetCurrentMethod.Name
                 Throw New Exception("Error In " & methodBaseName & " " & System.Environment.NewLine + _
                 "ErrorDetails " + System.Environment.NewLine + _
                 "input = " + input.ToString() + System.Environment.NewLine + _
-                Logger.FixIt.ErrorDetails(expression))
+                Logger.FixIt.ErrorDetails(ex))
             End Try
         End Function
     End Class
