@@ -28,7 +28,7 @@ Public Class ErrorForm
         InitializeComponent()
 
       Dim configFileName As String
-      Dim appGuidFromConfigFile As String
+      Dim savedAppConfigFile As String
       Dim parts() As String
       ' GetEntryAssembly is Nothing under an unmanaged host; the resulting exception leaves the
       ' path empty.
@@ -47,13 +47,13 @@ Public Class ErrorForm
          configFileName = ""
       End Try
 
-      appGuidFromConfigFile = Wrapper.appConfigFile
+      savedAppConfigFile = Wrapper.appConfigFile
 
       'is there a config file ?
       If System.IO.File.Exists(configFileName) = False Then
       Else
          ' Saves Wrapper's current file so it can be put back once this form's setting is read.
-         appGuidFromConfigFile = Wrapper.appConfigFile
+         savedAppConfigFile = Wrapper.appConfigFile
          Wrapper.appConfigFile = configFileName
 
          Try
@@ -75,11 +75,11 @@ Public Class ErrorForm
       End Select
 
       ' Restores the value saved above so other Wrapper users see their own config again.
-      Wrapper.appConfigFile = appGuidFromConfigFile
+      Wrapper.appConfigFile = savedAppConfigFile
 
     End Sub
 
-    Private Sub m_closeButton_Click(ByVal sender As Object, _
+    Private Sub btnClose_Click(ByVal sender As Object, _
                                     ByVal e As System.EventArgs) _
                             Handles btnClose.Click
         Me.Dispose()
