@@ -83,10 +83,9 @@ Namespace XML
                 ''прописываеЭМ путь к конфиг файлу, и проверяем есть ли он вообще
                 ''если не задан, то ставим свой, в той же папки что и файл выполнения, с которого запустили
                 If Me.appConfigFile Is Nothing OrElse Me.appConfigFile = "" OrElse Not System.IO.File.Exists(Me.appConfigFile) Then
-                    Dim ConfgBackup As System.AppDomain = System.AppDomain.CurrentDomain
                     ''переопределяем переменную appConfigFile - на дефолтное расположение config файла, 
                     ''задаваемое при настройки приложения
-                    Me.appConfigFile = ConfgBackup.SetupInformation.ConfigurationFile
+                    Me.appConfigFile = System.AppDomain.CurrentDomain.SetupInformation.ConfigurationFile
                 End If
                 ''---------------------------------- удаляем старый backup   ---------| 
                 If File.Exists(Me.appConfigFile + ".old") Then FilesAndDir.FileDelete(Me.appConfigFile + ".old", "")
@@ -123,7 +122,7 @@ Namespace XML
         ''' <remarks></remarks>
         Public Sub FormParameters(ByVal parameter As FormOptions)
             Dim config As AppSettings
-            Dim Heght, Wdth As Integer
+            Dim screenHeight, screenWidth As Integer
             Dim mess As String
 
             ' Window geometry keys are stored in the same appSettings section that the editor
@@ -155,15 +154,15 @@ Namespace XML
                         If Me.Top < 0 Then Me.Top = 0
                         Me.Left = CType(config.GetValue(Me.Name + "Left"), Integer)
                         If Me.Left < 0 Then Me.Left = 0
-                        Wdth = Screen.PrimaryScreen.Bounds.Width
+                        screenWidth = Screen.PrimaryScreen.Bounds.Width
                         Me.Width = CType(config.GetValue(Me.Name + "Width"), Integer)
                         ' A width below 0 or wider than the primary screen is replaced by half the
                         ' screen width; on a 1920-pixel screen that is 960. The Resize handler
                         ' then still raises anything below 488.
-                        If Me.Width < 0 Or Me.Width > Wdth Then Me.Width = CInt(Wdth / 2)
-                        Heght = Screen.PrimaryScreen.Bounds.Height
+                        If Me.Width < 0 Or Me.Width > screenWidth Then Me.Width = CInt(screenWidth / 2)
+                        screenHeight = Screen.PrimaryScreen.Bounds.Height
                         Me.Height = CType(config.GetValue(Me.Name + "Height"), Integer)
-                        If Me.Height < 0 Or Me.Height > Heght Then Me.Height = CInt(Heght / 2)
+                        If Me.Height < 0 Or Me.Height > screenHeight Then Me.Height = CInt(screenHeight / 2)
                     Catch ex As Exception
                         mess = "Неправильные данные для восстановления формы в конфигурационном файле - " & vbCrLf & _
                                 Me.appConfigFile & vbCrLf & _
@@ -409,14 +408,14 @@ Namespace XML
             Dim expr, Result As String
             Dim myMatches As ArrayList
             Dim FindReplace As RegexExp.FindReplace
-            Dim Replaced As Boolean
+            Dim bError As Boolean
 
             FindReplace = New FindReplace(Me.appConfigFile)
-            Replaced = False
+            bError = False
             ''------------------- Находим комментарий с нужными нам словами --------------------------------|
             ' $ is doubled in replacements, so a $ in the key, comment or value stays as typed.
-            Result = FindReplace.Replace(Me.expression, ("<!-- """ + key + """ " + comments + " -->").Replace("$", "$$"), Replaced, RegexExp.FindReplace.regexExpOptions.CMWC)
-            If Result.Length > 0 And Replaced = False Then
+            Result = FindReplace.Replace(Me.expression, ("<!-- """ + key + """ " + comments + " -->").Replace("$", "$$"), bError, RegexExp.FindReplace.regexExpOptions.CMWC)
+            If Result.Length > 0 And bError = False Then
                 ''--------------------------------------- Перезаписываем config  --------------------------------|
                 FilesAndDir.WriteFile(Me.appConfigFile, Result, "")
                 FindReplace = Nothing
@@ -452,14 +451,14 @@ Namespace XML
 
             expr = "\s+<add\skey=""" + keyPattern + """(.+?)>"
             ''--------------------------------------- Обновляем config item --------------------------------|
-            myMatches = FindReplace.GetMatchArrayList(expr, Replaced, RegexExp.FindReplace.regexExpOptions.CMWC, False)
+            myMatches = FindReplace.GetMatchArrayList(expr, bError, RegexExp.FindReplace.regexExpOptions.CMWC, False)
             ' The file is rewritten only when exactly one add element matches. With zero or
             ' several matches the function returns False and the comment is not written.
             If myMatches.Count = 1 Then
                 ' The match includes the leading whitespace and the whole add element. Putting
                 ' CRLF, four spaces and the comment in front of that match places the comment on
                 ' its own line just above the add element, and leaves the element unchanged.
-                Result = FindReplace.Replace(expr, (vbCrLf + "    <!-- """ + key + """ " + comments + " -->" + myMatches.Item(0).ToString).Replace("$", "$$"), Replaced, RegexExp.FindReplace.regexExpOptions.CMWC)
+                Result = FindReplace.Replace(expr, (vbCrLf + "    <!-- """ + key + """ " + comments + " -->" + myMatches.Item(0).ToString).Replace("$", "$$"), bError, RegexExp.FindReplace.regexExpOptions.CMWC)
                 ''--------------------------------------- Сохраняем --------------------------------|
                 FilesAndDir.WriteFile(Me.appConfigFile, Result, "")
                 FindReplace = Nothing
@@ -497,14 +496,14 @@ Namespace XML
         ''' <remarks></remarks>
         Private Sub ShowError(ByVal message As String, Optional ByVal msgType As Constants.MessageType = Constants.MessageType.Errors, _
                                 Optional ByVal showMsg As Boolean = True)
-            Dim Err As FixIt
+            Dim fix As FixIt
             Try
                 ' The cursor is reset first so the wait cursor set by the update button does not
                 ' stay on while the message is shown.
                 Cursor.Current = Cursors.Default
-                Err = New FixIt
-                Err.ShowWriteError(message, appConfigFile, msgType, showMsg, False, True)
-                Err = Nothing
+                fix = New FixIt
+                fix.ShowWriteError(message, appConfigFile, msgType, showMsg, False, True)
+                fix = Nothing
             Catch ex As Exception
                 ' If reporting the error fails, the details of that failure are shown in a plain
                 ' message box.
