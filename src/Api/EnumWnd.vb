@@ -154,7 +154,7 @@ Public Class EnumWnd
     ''' When several windows share the title, the last one enumerated wins, since each match
     ''' overwrites HwndWindow.
     ''' </summary>
-    Private Sub FindWnds(ByVal hwnd As IntPtr, ByVal className As String)
+    Private Sub FindWnds(ByVal hwnd As IntPtr, ByVal message As String)
 
         ' Set the returned values.
         HwndWindow = hwnd
