@@ -129,8 +129,8 @@ Namespace FileSystemWatcher
           Return m.MoveSafeFile(fileName, destinationFileName)
         Catch ex As Exception
           ' Rnd is in [0, 1), so Int(501 * Rnd()) is 0 to 500; for example 0.999 gives 500.
-          Dim RNDD As Integer = Int(501 * Rnd() + 0)
-          System.Threading.Thread.Sleep(RNDD)
+          Dim delay As Integer = Int(501 * Rnd() + 0)
+          System.Threading.Thread.Sleep(delay)
           If Not System.IO.File.Exists(fileName) Then
             Exit Try
           End If
