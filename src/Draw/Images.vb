@@ -254,8 +254,7 @@ Namespace Draw
 
             ' Called for its side effect of resizing the PictureBox. The returned ratio is not
             ' used.
-            Dim sAspectRatio As Double = _
-                CalculateAspectRatioAndSetDimensions( _
+            CalculateAspectRatioAndSetDimensions( _
                 picImage)
 
             Dim iThumbWidth As Integer = CType( _
