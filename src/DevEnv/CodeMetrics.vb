@@ -63,9 +63,7 @@ Public Class CodeMetrics
             ' counts zero, instead of raising an exception.
             Return result
         Else
-            result = New Metrics
-            result = GetProcedireMetrics(procText)
-            Return result
+            Return GetProcedireMetrics(procText)
         End If
     End Function
     ''' <summary>
@@ -97,7 +95,7 @@ Public Class CodeMetrics
             ' Continued lines are subtracted because each one belongs to the statement on the next
             ' line. For example, 20 total, 3 comment, 2 continued and 4 empty lines give 11 lines
             ' of code.
-            metrics.linesOfCode = CStr(metrics.totalLinesProcedure - metrics.commnentsLine - metrics.logicalLines - metrics.emptyLinesCount)
+            metrics.linesOfCode = metrics.totalLinesProcedure - metrics.commnentsLine - metrics.logicalLines - metrics.emptyLinesCount
             ' The Integer result is narrowed to Byte, so this field holds 0 to 255.
             metrics.cyclomaticComplexity = GetCyclomaticComplexity(procedureText)
             ' --------------------------------------------
