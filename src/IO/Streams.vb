@@ -27,7 +27,7 @@ Namespace IO
 		Public Function FileToStrBuilder(ByVal fileName As String, ByVal encoding As Coding.Encode, ByVal codePage As Coding.CodePage) As StringBuilder
 			' A missing file gives Nothing rather than an error, so callers must check the result.
 			If System.IO.File.Exists(fileName) = False Then Return Nothing
-			Dim objStringBuilder As New StringBuilder
+			Dim objStringBuilder As StringBuilder
 			Dim objStreamReader As System.IO.StreamReader
 
 			Try
@@ -64,7 +64,7 @@ Namespace IO
 		''' </returns>
 		Public Function FileToStrBuilder(ByVal fileName As String, ByVal encoding As System.Text.Encoding) As StringBuilder
 			If System.IO.File.Exists(fileName) = False Then Return Nothing
-			Dim objStringBuilder As New StringBuilder
+			Dim objStringBuilder As StringBuilder
 			Dim objStreamReader As System.IO.StreamReader
 
 			Try
@@ -106,10 +106,9 @@ Namespace IO
 
 			Try
 				' задаем кодировку, чтобы её не потерять при перезаписи
-				Dim strMAIN As StringBuilder = New StringBuilder
 				' Reading and writing use the same encoding and code page, so the rewritten file
 				' keeps its encoding. The whole file is held in memory.
-				strMAIN = FileToStrBuilder(fileName, encoding, codePage)
+				Dim strMAIN As StringBuilder = FileToStrBuilder(fileName, encoding, codePage)
 				StringBuilderToFile(strMAIN.Replace(search, replace), fileName, encoding, codePage)
 				strMAIN = Nothing
 			Catch exc As Exception
@@ -137,8 +136,7 @@ Namespace IO
 
 			Try
 				' задаем кодировку, чтобы её не потерять при перезаписи
-				Dim strMAIN As StringBuilder = New StringBuilder
-				strMAIN = FileToStrBuilder(fileName, encoding)
+				Dim strMAIN As StringBuilder = FileToStrBuilder(fileName, encoding)
 				StringBuilderToFile(strMAIN.Replace(search, replace), fileName, encoding)
 				strMAIN = Nothing
 			Catch exc As Exception
@@ -176,7 +174,7 @@ Namespace IO
 
 				' Append is False, so the file is created or fully overwritten.
 				writer = New System.IO.StreamWriter(fileName, False, ecd.TARGET_ENCODING)
-				writer.Write(CType(strBuilder, Object))
+				writer.Write(strBuilder)
 				Exit Sub
 			Catch exc As Exception
 				Throw New Exception("Error in Streams.StringBuilderToFile" & vbCrLf & _
@@ -220,7 +218,7 @@ Namespace IO
 				' The encoding object is passed as given. Any preamble it has is written at the
 				' start of the file.
 				writer = New System.IO.StreamWriter(fileName, False, encoding)
-				writer.Write(CType(strBuilder, Object))
+				writer.Write(strBuilder)
 				Exit Sub
 			Catch exc As Exception
 				Throw New Exception("Error in Streams.StringBuilderToFile" & vbCrLf & _
