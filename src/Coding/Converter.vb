@@ -64,10 +64,7 @@ Namespace Coding
                 ToEncoding.GetChars(ToEncodingBPoint, 0, ToEncodingBPoint.Length, ToEncodingChar, 0)
 
                 'Форматирование результата декодирования
-                Dim ToEncodingString As String
-                ToEncodingString = New String(ToEncodingChar)
-
-                Return ToEncodingString
+                Return New String(ToEncodingChar)
             Catch ex As Exception
                 Throw New Exception(ex.Message)
             End Try
@@ -175,7 +172,7 @@ Namespace Coding
         ''' </summary>
         Shared Function FileEncodeDecode(ByVal sourceFile As String, ByVal destFile As String, ByVal sourceEncode As Encode, ByVal sourceCodePage As CodePage, ByVal destEncode As Encode, ByVal destCodePage As CodePage) As String
 
-            Dim resultConvert As New StringBuilder
+            Dim resultConvert As StringBuilder
             Try
 
                 Dim fileStreams As New SysaLix.Common.IO.Streams
