@@ -374,7 +374,6 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
         Public Shared Function GetProcedureName(ByVal selectionText As String, Optional ByRef type As String = "") As String
             Dim splitFuncName() As String 'Важна короткий код. его и делим
             Dim varName As String
-            Dim nameValue As String
 
             Dim r As New RegexExp.FindReplace(selectionText)
             Dim result As Exception 'ссылка на возможное исключение
@@ -391,8 +390,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                     ' The last space-separated token is the name, so "Public Shared Function Add"
                     ' gives "Add". The "Sub New" alternative yields "New", which
                     ' GetTestsProcedures skips.
-                    nameValue = splitFuncName(splitFuncName.GetUpperBound(0)).Trim 'Последний пробел
-                    Return nameValue
+                    Return splitFuncName(splitFuncName.GetUpperBound(0)).Trim 'Последний пробел
                 Else
                 End If
                 varName = r.GetOneMatch(PropertyName, False, RegexExp.FindReplace.regexExpOptions.CMWC)
@@ -401,8 +399,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                     type = CStr(LanguageType.ltProperty)
                     ' The match starts with whitespace, so " Property Count" splits into "",
                     ' "Property" and "Count", and the name is at index 2.
-                    nameValue = splitFuncName(2).Trim() 'Последний пробел
-                    Return nameValue
+                    Return splitFuncName(2).Trim() 'Последний пробел
                 Else
                 End If
 
@@ -413,8 +410,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                     ' Enums also begins with one whitespace character. " Private Enum
                     ' LanguageType" splits into "", "Private", "Enum" and "LanguageType", so the
                     ' name is at index 3.
-                    nameValue = splitFuncName(3).Trim() 'Последний пробел
-                    Return nameValue
+                    Return splitFuncName(3).Trim() 'Последний пробел
                 Else
                 End If
                 varName = r.GetOneMatch("\w*\sAs\s", False, RegexExp.FindReplace.regexExpOptions.CMWC)
@@ -422,16 +418,14 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                     splitFuncName = varName.Split(" "c) 'Разбиваю на составные части
                     type = CStr(LanguageType.ltVariable)
                     ' For "count As " the first token, "count", is the name.
-                    nameValue = splitFuncName(0).Trim() 'Последний пробел
-                    Return nameValue
+                    Return splitFuncName(0).Trim() 'Последний пробел
                 Else
                 End If
                 varName = r.GetOneMatch(ClassName, False, RegexExp.FindReplace.regexExpOptions.CMWC)
                 If varName <> "" Then
                     splitFuncName = varName.Split(" "c) 'Разбиваю на составные части
                     type = CStr(LanguageType.ltClass)
-                    nameValue = splitFuncName(splitFuncName.GetUpperBound(0)).Trim 'Последний пробел
-                    Return nameValue
+                    Return splitFuncName(splitFuncName.GetUpperBound(0)).Trim 'Последний пробел
                 Else
                 End If
 
@@ -439,8 +433,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                 If varName <> "" Then
                     splitFuncName = varName.Split(" "c) 'Разбиваю на составные части
                     type = CStr(LanguageType.ltNameSpace)
-                    nameValue = splitFuncName(splitFuncName.GetUpperBound(0)).Trim 'Последний пробел
-                    Return nameValue
+                    Return splitFuncName(splitFuncName.GetUpperBound(0)).Trim 'Последний пробел
                 Else
                 End If
 
@@ -751,7 +744,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
             'Начало Поля имя процедуры и ее блока 
 
             'Beginning posture and name blocks of that procedure
-            Dim r As New RegexExp.FindReplace(common.IO.FilesAndDir.FileToString(projectFile, "", ""))
+            Dim r As New RegexExp.FindReplace(Common.IO.FilesAndDir.FileToString(projectFile, "", ""))
             Try
 #Region ":::Найти NameSpace из файла проекта (находим общий namespace Корневой)"
                 info.RootNameSpace = r.GetOneMatchByNumber("<RootNamespace>.*?</RootNamespace>", RegexExp.FindReplace.numberMatch.First, RegexExp.FindReplace.regexExpOptions.CMSWC)
@@ -762,7 +755,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
 
 
 #Region ":::Найти NameSpace из файла класса  (ищем только namespace класса)"
-                r.TextToParse = common.IO.FilesAndDir.FileToString(fileName, "", "")
+                r.TextToParse = Common.IO.FilesAndDir.FileToString(fileName, "", "")
                 info.ClassNameSpace = r.GetOneMatchByNumber(ClassNameSpace, RegexExp.FindReplace.numberMatch.First, RegexExp.FindReplace.regexExpOptions.CMSWC)
                 If info.ClassNameSpace <> "" Then
                     Dim output() As String = info.ClassNameSpace.Trim.Split(" "c)
@@ -1017,7 +1010,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
         ''' <returns>Возвращает True если файл записан</returns>
         Public Shared Function WriteToStrings(ByVal fileName As String, ByVal regex As String, ByVal controlName As String, ByVal controlText As String) As Boolean
             Dim outputText As String = ""
-            Dim r As New RegexExp.FindReplace(common.IO.FilesAndDir.FileToString(fileName, "", ""))
+            Dim r As New RegexExp.FindReplace(Common.IO.FilesAndDir.FileToString(fileName, "", ""))
             ' An empty result means the control has no declaration yet, so one is added at the end
             ' of the file.
             Dim findValue As String = r.GetOneMatch(regex, False, RegexExp.FindReplace.regexExpOptions.CMWC)
@@ -1036,7 +1029,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                     MsgBox("Ошибка при замене End\sModule.* на     Friend Shared " & controlName & " As String = """ & controlText & """" & vbCrLf & "End Class", MsgBoxStyle.Critical)
                     Return False 'the file is left as it was
                 End If
-                common.IO.FilesAndDir.WriteFile(fileName, outputText, "") 'Самая последняя строка End Module меняю как нужно мне.
+                Common.IO.FilesAndDir.WriteFile(fileName, outputText, "") 'Самая последняя строка End Module меняю как нужно мне.
             Else
                 If controlText Is Nothing Then
                 Else
@@ -1050,7 +1043,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                 If outputText.Length < 120 Then
                     Throw New Exception("Ошибка при замене " & controlName & " на     Friend Shared " & controlName & " = """ & controlText & """" & vbCrLf & "End Classв файле - " & fileName)
                 End If
-                common.IO.FilesAndDir.WriteFile(fileName, outputText, "") 'Самая последняя строка End Module меняю как нужно мне.
+                Common.IO.FilesAndDir.WriteFile(fileName, outputText, "") 'Самая последняя строка End Module меняю как нужно мне.
             End If
             r = Nothing
             ' True is returned whenever execution gets this far; False is returned when the file
@@ -1083,7 +1076,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                     MsgBox("не могу найти ....End.Sub.'prepareHelp", MsgBoxStyle.Critical)
                     Return ""
                 Else
-                    common.IO.FilesAndDir.WriteFile(fileName, outputText, "")
+                    Common.IO.FilesAndDir.WriteFile(fileName, outputText, "")
                 End If
                 Return outputText
             Catch result As Exception
@@ -1121,7 +1114,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                     MsgBox("не могу найти #End Region 'ControlDescription", MsgBoxStyle.Critical)
                     Return ""
                 Else
-                    common.IO.FilesAndDir.WriteFile(fileName, outputText, "")
+                    Common.IO.FilesAndDir.WriteFile(fileName, outputText, "")
                 End If
                 Return outputText
             Catch result As Exception
@@ -1153,7 +1146,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
             Try
                 Dim results As String
                 Dim failuresPositionCount As Integer
-                Dim r As New RegexExp.FindReplace(common.IO.FilesAndDir.FileToString(fileName, "", ""))
+                Dim r As New RegexExp.FindReplace(Common.IO.FilesAndDir.FileToString(fileName, "", ""))
                 results = r.GetOneMatchByNumber(reg, RegexExp.FindReplace.numberMatch.First, RegexExp.FindReplace.regexExpOptions.CMSWC)
                 failuresPositionCount = results.IndexOf("failures=")
                 ' "failures= " is 10 characters, which is the length of "failures=" plus the
