@@ -58,10 +58,10 @@ Namespace Global.SysaLix
                     connection.Close()
 
                 Catch ex As Exception
-                    Dim calName As String = System.Reflection.MethodBase.GetCurrentMethod().Name
+                    Dim methodName As String = System.Reflection.MethodBase.GetCurrentMethod().Name
                     ' On failure errorString holds the query, the table name and the error
                     ' details, the result is Nothing, and ConnectionCompleted is not raised.
-                    errorString = "Error in  " & calName & " " & vbCrLf & "details : sqlString  = " & sqlSring.ToString & vbCrLf & "table = " & table.ToString & vbCrLf & FixIt.ErrorDetails(ex)
+                    errorString = "Error in  " & methodName & " " & vbCrLf & "details : sqlString  = " & sqlSring.ToString & vbCrLf & "table = " & table.ToString & vbCrLf & FixIt.ErrorDetails(ex)
                     CreateMyDataSet = Nothing
                     Exit Function
                 End Try
@@ -76,21 +76,21 @@ Namespace Global.SysaLix
         ''' The connection has to be closed on entry, since Open throws on an open one. Returns ""
         ''' on success, otherwise the error text; nothing is thrown to the caller.
         ''' </summary>
-        Public Function CreateMySqlCommand(ByVal sqlQuery As String, ByVal connectionString As SqlConnection) As String
+        Public Function CreateMySqlCommand(ByVal sqlQuery As String, ByVal connection As SqlConnection) As String
             Try
-                Dim command As SqlCommand = New SqlCommand(sqlQuery, connectionString)
+                Dim command As SqlCommand = New SqlCommand(sqlQuery, connection)
                 command.Connection.Open()
                 command.ExecuteNonQuery()
                 command.Connection.Close()
-                connectionString.Close()
+                connection.Close()
 
                 Return ""
             Catch ex As Exception
                 Return "Error in CreateMySqlCommand" & vbCrLf & _
                         "details :" & vbCrLf & _
-                        "sqlQuery = " & sqlQuery.ToString & vbCrLf & "сonnectionString = " & connectionString.ToString & vbCrLf & vbCrLf & vbCrLf & FixIt.ErrorDetails(ex)
+                        "sqlQuery = " & sqlQuery.ToString & vbCrLf & "сonnectionString = " & connection.ToString & vbCrLf & vbCrLf & vbCrLf & FixIt.ErrorDetails(ex)
             Finally
-                connectionString.Close()
+                connection.Close()
             End Try
         End Function
 
