@@ -106,7 +106,6 @@ Namespace Encryption
         Public Function Decrypt(ByVal cipherText As String, ByVal pairXmlKey As String) As String
             Dim plainBytes As Byte()
             Dim cipherbytes As Byte()
-            Dim originalData As String
 
             ' Данные сгенерированные RSA ключами
             Dim uEncode As UnicodeEncoding = New UnicodeEncoding()
@@ -116,8 +115,7 @@ Namespace Encryption
                 cipherbytes = Convert.FromBase64String(cipherText)
                 plainBytes = rsaProvider.Decrypt(cipherbytes, False)
                 ' Decodes as UTF-16 to match the encoding used by Encrypt.
-                originalData = uEncode.GetString(plainBytes)
-                Return originalData
+                Return uEncode.GetString(plainBytes)
             Catch ex As Exception
                 MsgBox(ex.Message)
                 Return ""
