@@ -229,33 +229,33 @@ Public Class Sort
     End Sub
 
     Private Shared Sub Merge(ByVal subArray1 As Integer(), ByVal subArray2 As Integer(), ByRef finalArray As Integer())
-        Dim let1 As Integer = 0
-        Dim let2 As Integer = 0
-        Dim letFin As Integer = 0
+        Dim index1 As Integer = 0
+        Dim index2 As Integer = 0
+        Dim indexFinal As Integer = 0
 
         ' Unmerged elements still
-        While let1 < subArray1.Length And let2 < subArray2.Length
+        While index1 < subArray1.Length And index2 < subArray2.Length
             ' On ties the element is taken from subArray2, so equal values from the second half
             ' come first.
-            If subArray1(let1) < subArray2(let2) Then
-                finalArray(letFin) = subArray1(let1)
-                let1 += 1
+            If subArray1(index1) < subArray2(index2) Then
+                finalArray(indexFinal) = subArray1(index1)
+                index1 += 1
             Else
-                finalArray(letFin) = subArray2(let2)
-                let2 += 1
+                finalArray(indexFinal) = subArray2(index2)
+                index2 += 1
             End If
-            letFin += 1
+            indexFinal += 1
         End While
         ' Dump remaining elements
-        While let1 < subArray1.Length
-            finalArray(letFin) = subArray1(let1)
-            letFin += 1
-            let1 += 1
+        While index1 < subArray1.Length
+            finalArray(indexFinal) = subArray1(index1)
+            indexFinal += 1
+            index1 += 1
         End While
-        While let2 < subArray2.Length
-            finalArray(letFin) = subArray2(let2)
-            letFin += 1
-            let2 += 1
+        While index2 < subArray2.Length
+            finalArray(indexFinal) = subArray2(index2)
+            indexFinal += 1
+            index2 += 1
 
         End While
     End Sub
