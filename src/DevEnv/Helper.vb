@@ -136,7 +136,7 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
             Try
                 Dim arrSelectionText As ArrayList
                 Dim varSelectionTextVar As String
-                Dim varSelectionTextMethodName As String
+                Dim varSelectionTextClassName As String
                 Dim lngSelectionText As Short
                 Dim varSelectionTextAll As String  'входная переменная для 
                 Dim result As Exception 'ссылка на возможное исключение
@@ -146,12 +146,12 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                     myObjectName = myObjectName.Replace("Namespace", "").Trim
                     ' The class declaration must be indented and follow a line break; a "Public
                     ' Class" at column 0 is not found.
-                    varSelectionTextMethodName = r.GetOneMatch("\n\s+Public\sClass\s\w*", False, RegexExp.FindReplace.regexExpOptions.CMSWC)
-                    varSelectionTextMethodName = varSelectionTextMethodName.Replace("Public ", "").Trim
-                    varSelectionTextMethodName = varSelectionTextMethodName.Replace("Class ", "").Trim
+                    varSelectionTextClassName = r.GetOneMatch("\n\s+Public\sClass\s\w*", False, RegexExp.FindReplace.regexExpOptions.CMSWC)
+                    varSelectionTextClassName = varSelectionTextClassName.Replace("Public ", "").Trim
+                    varSelectionTextClassName = varSelectionTextClassName.Replace("Class ", "").Trim
                     ' With namespace "App" and class "Helper" this gives "myObject = New
                     ' App.Helper".
-                    myObjectName = "myObject = New " & myObjectName & "." & varSelectionTextMethodName
+                    myObjectName = "myObject = New " & myObjectName & "." & varSelectionTextClassName
 
                     testMethod.methodName = "SetUp"
                     ' Only a caller-supplied setUp that contains the token "classNameSpace"
