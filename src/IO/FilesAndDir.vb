@@ -877,11 +877,11 @@ Namespace IO
             Try
                 Dim counter As Integer = 0
                 ' Waits for write access with up to seven 100 ms pauses, about 700 ms, then
-                ' continues whether or not access was granted. The 1 converts to True, the write
-                ' check. A missing file never passes the check, so it always waits the full time
-                ' before being created.
+                ' continues whether or not access was granted. True asks for the write check. A
+                ' missing file never passes the check, so it always waits the full time before
+                ' being created.
                 Do
-                    If FilesAndDir.GetStatusFile(fileName, 1) Then Exit Do
+                    If FilesAndDir.GetStatusFile(fileName, True) Then Exit Do
                     Threading.Thread.Sleep(100)
                     counter += 1
                     If counter > 6 Then Exit Do
