@@ -130,7 +130,6 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
             Dim testMethod As New testMethods
             Dim foundName As String
             Dim myObjectName As String
-            Dim myObject As String
 
             Dim r As New RegexExp.FindReplace(input) ' Объявляю класс регулярных выражений
             Try
@@ -138,7 +137,6 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                 Dim varSelectionTextVar As String
                 Dim varSelectionTextClassName As String
                 Dim lngSelectionText As Short
-                Dim varSelectionTextAll As String  'входная переменная для 
                 Dim result As Exception 'ссылка на возможное исключение
                 Try
                     ' "\w*" stops at the first dot, so "Namespace App.Tools" yields only "App".
@@ -167,7 +165,6 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                     arrTests.Add(testMethod)
 
                     arrSelectionText = r.GetMatchArrayList(ProcedureComment, False, RegexExp.FindReplace.regexExpOptions.CMSWC, False)
-                    varSelectionTextAll = ""
                     ' The Short counter limits the loop to 32767 matches.
                     For lngSelectionText = 0 To arrSelectionText.Count - 1
                         varSelectionTextVar = arrSelectionText(lngSelectionText)
@@ -185,7 +182,6 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
                         testMethod.methodTest = testMethod.methodTest.Replace("'''         '", "'")
                         testMethod.methodTest = testMethod.methodTest.Replace("'''", "'")
                         arrTests.Add(testMethod)
-                        varSelectionTextAll = varSelectionTextAll & testMethod.methodTest & vbCrLf & vbCrLf
                     Next
                     arrSelectionText = Nothing
                     Return arrTests
@@ -214,10 +210,8 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
             Dim inputBack As String = input 'Сохраняю исходный текст процедуры
 
             Try
-                Dim sCount As Short
                 Dim sCountMax As Short 'счетчик
                 Dim arrComments() As String 'массив для разбития строки
-                Dim arrVariables() As String 'массив 
                 Dim arrCommentsSub() As String 'массив 
                 Dim strVariables As String 'переменные
                 Dim varTitle As String ' Заголовок процедуры
@@ -494,8 +488,6 @@ Public Const ProcedureComment As String = "<summary>.*?\s(Function\s.*?(As\s.*?|
             Dim bolIsFound As Boolean
             Dim lngTest As Short    'счетчик
             Dim varReturnedValue As String
-            Dim outputTrim As String
-            Dim outputTrimShow As String
             Dim r As New RegexExp.FindReplace(input)
             Dim result As Exception 'ссылка на возможное исключение
             Try
