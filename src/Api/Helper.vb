@@ -41,7 +41,6 @@ Public Class Helper
 
         Dim DosPath As String
         Dim mLen As Integer
-        Dim mReturn As Integer
         Dim mString As String
 
         ' Nothing or an empty path is handed back as it came, without calling the API.
@@ -59,7 +58,7 @@ Public Class Helper
 
             ' The API writes the short name into the null-filled mString. The text is then cut at
             ' the first null by StripPath.
-            mReturn = GetShortPathName(longPath, mString, mLen)
+            GetShortPathName(longPath, mString, mLen)
             DosPath = StripPath(mString)
 
             ' If nothing was written, the buffer still starts with a null and StripPath yields "".
